@@ -1,0 +1,49 @@
+Partial Class ucLCA
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents SfDataGrid2 As Syncfusion.WinForms.DataGrid.SfDataGrid
+    Friend WithEvents TabControl As Windows.Forms.TabControl
+    Friend WithEvents TabModel As Windows.Forms.TabPage
+    Friend WithEvents TabSettings As Windows.Forms.TabPage
+    Friend WithEvents TabProject As Windows.Forms.TabPage
+    Friend WithEvents TabMaterials As Windows.Forms.TabPage
+    Friend WithEvents TabLogin As Windows.Forms.TabPage
+    Friend WithEvents PropertyGridSettings As Windows.Forms.PropertyGrid
+    Friend WithEvents ToolStrip2 As Windows.Forms.ToolStrip
+    Friend WithEvents tsbMaterials As Windows.Forms.ToolStripButton
+    Friend WithEvents TabCategories As Windows.Forms.TabPage
+    Friend WithEvents ToolStrip1 As Windows.Forms.ToolStrip
+    Friend WithEvents tsbCategories As Windows.Forms.ToolStripButton
+    Friend WithEvents SfDataGrid1 As Syncfusion.WinForms.DataGrid.SfDataGrid
+    Friend WithEvents TabResults As Windows.Forms.TabPage
+    Friend WithEvents ToolStrip3 As Windows.Forms.ToolStrip
+    Friend WithEvents tsbResults As Windows.Forms.ToolStripButton
+    Friend WithEvents tsbModelScope As Windows.Forms.ToolStripButton
+    Friend WithEvents tsbRoundtrip As Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStrip4 As Windows.Forms.ToolStrip
+    Friend WithEvents SfDataGrid3 As Syncfusion.WinForms.DataGrid.SfDataGrid
+    Friend WithEvents tsbWriteExcel As Windows.Forms.ToolStripButton
+    Friend WithEvents tslTotal As Windows.Forms.ToolStripLabel
+    Friend WithEvents tsbBenchmark As Windows.Forms.ToolStripButton
+    Friend WithEvents ImageList1 As Windows.Forms.ImageList
+    Friend WithEvents PropertyGridProject As Windows.Forms.PropertyGrid
+    Friend WithEvents ToolStrip5 As Windows.Forms.ToolStrip
+    Friend WithEvents tsbLogin As Windows.Forms.ToolStripButton
+    Friend WithEvents PropertyGridLogin As Windows.Forms.PropertyGrid
+    Friend WithEvents ToolStripSeparator5 As Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator7 As Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator8 As Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator4 As Windows.Forms.ToolStripSeparator
+    Friend WithEvents tslLogged As Windows.Forms.ToolStripLabel
+    Friend WithEvents tsbCloud As Windows.Forms.ToolStripButton
+    Friend WithEvents TabGraphics As Windows.Forms.TabPage
+    Friend WithEvents ToolStrip6 As Windows.Forms.ToolStrip
+    Friend WithEvents tsbPopulateChart As Windows.Forms.ToolStripButton
+    Friend WithEvents tsbIsolate As Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator10 As Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsbIntensity As Windows.Forms.ToolStripButton
+    Friend WithEvents TreeView1 As Windows.Forms.TreeView
+    Friend WithEvents tsbImpact As Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator13 As Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsbIni As Windows.Forms.ToolStripButton
+End Class

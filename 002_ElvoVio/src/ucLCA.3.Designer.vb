@@ -1,0 +1,52 @@
+Partial Class ucLCA
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents ToolStripSeparator1 As ToolStripSeparator
+    Friend WithEvents SplitContainer1 As SplitContainer
+    Friend WithEvents cbEpd As Syncfusion.WinForms.ListView.SfComboBox
+    Friend WithEvents tsbFilterResources As ToolStripButton
+    Friend WithEvents ToolStripSeparator2 As ToolStripSeparator
+    Friend WithEvents cbEnvironment As Syncfusion.WinForms.ListView.SfComboBox
+    Friend WithEvents cbCountries As Syncfusion.WinForms.ListView.SfComboBox
+    Friend WithEvents cbMaterial As Syncfusion.WinForms.ListView.SfComboBox
+    Friend WithEvents tsbApplyFilter As ToolStripButton
+    Friend WithEvents tsbClearFilters As ToolStripButton
+    Friend WithEvents Label4 As Label
+    Friend WithEvents Label3 As Label
+    Friend WithEvents Label2 As Label
+    Friend WithEvents Label1 As Label
+    Friend WithEvents TabControl1 As TabControl
+    Friend WithEvents TabOptions As TabPage
+    Friend WithEvents TabRevit As TabPage
+    Friend WithEvents Panel1 As Panel
+    Friend WithEvents TableLayoutPanel1 As TableLayoutPanel
+    Friend WithEvents lbRevit As ListBox
+    Friend WithEvents Label5 As Label
+    Friend WithEvents lbAdditional As ListBox
+    Friend WithEvents ImageList2 As ImageList
+    Friend WithEvents ToolStripSeparator3 As ToolStripSeparator
+    Friend WithEvents tsbLCAProfile As ToolStripButton
+    Friend WithEvents TabCache As TabPage
+    Friend WithEvents SfDataGrid4 As Syncfusion.WinForms.DataGrid.SfDataGrid
+    Friend WithEvents ToolStrip7 As ToolStrip
+    Friend WithEvents tsbSerializeCache As ToolStripButton
+    Friend WithEvents tsbDeserializeCache As ToolStripButton
+    Friend WithEvents tsbResetCache As ToolStripButton
+    Friend WithEvents tsbHelp As ToolStripButton
+    Friend WithEvents tsbMaterialsFind As ToolStripButton
+    Friend WithEvents ToolStripSeparator9 As ToolStripSeparator
+    Friend WithEvents tsbResultsFind As ToolStripButton
+    Friend WithEvents ToolStripSeparator12 As ToolStripSeparator
+    Friend WithEvents ToolStripSeparator11 As ToolStripSeparator
+    Friend WithEvents tsbUpdateResults As ToolStripButton
+    Friend WithEvents ToolStripSeparator15 As ToolStripSeparator
+    Friend WithEvents tsbIsolateMaterials As ToolStripButton
+    Friend WithEvents TabDefaults As TabPage
+    Friend WithEvents SfDataGrid5 As Syncfusion.WinForms.DataGrid.SfDataGrid
+    Friend WithEvents ToolStrip8 As ToolStrip
+    Friend WithEvents tsbUpdateBenchmarks As ToolStripButton
+    Friend WithEvents tsbUpdateMaterials As ToolStripButton
+    Friend WithEvents tsbGetResults As ToolStripButton
+    Friend WithEvents tsbWriteAll As ToolStripButton
+    Friend WithEvents tsbUpdateResources As ToolStripButton
+End Class
