@@ -155,7 +155,7 @@ Module ModPublic
     Public lcaUrl As String
     Public lcaId As String = ""
     Public lcaName As String = ""
-    Public apimaterials As List(Of MaterialInfo)
+    Public apimaterials As List(Of Seltator.MaterialInfo)
     Public WithEvents modelTree As System.Windows.Forms.TreeView
     Public curMaterialInfo As MaterialInfo
     Public bypassCache As Boolean = False

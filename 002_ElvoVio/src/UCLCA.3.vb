@@ -15,18 +15,6 @@ Imports Document = Autodesk.Revit.DB.Document
 Partial Public Class ucLCA
     Inherits System.Windows.Forms.UserControl
 
-#Region "Windows calls"
-    Private Const TVIS_STATEIMAGEMASK As Integer = &HF000
-    ''' <summary>
-    ''' TV_FIRST (&amp;H1100) + 63 is the Unicode form of TVM_SETITEM. CharSet.Auto marshals as
-    ''' Unicode on NT-based Windows, so the message and the marshalling agree.
-    ''' </summary>
-    Private Const TVM_SETITEM As Integer = &H1100 + 63
-
-    <DllImport("user32.dll", CharSet:=CharSet.Auto)>
-    Private Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, ByRef lParam As TVITEM) As IntPtr
-    End Function
-#End Region
 
     Private Sub tsbResultsFind_Click(sender As Object, e As EventArgs) Handles tsbResultsFind.Click
         Try

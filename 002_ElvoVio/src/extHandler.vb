@@ -54,7 +54,7 @@ Public Class extHandler
                     GetMaterials(uidoc, doc)
                     intEventExecuted = True
                 Case 5
-                    GetLinkedDocuments(app, uidoc, doc)
+                    FindLinkedDocuments(app, uidoc, doc)
                     intEventExecuted = True
                 Case 6
 

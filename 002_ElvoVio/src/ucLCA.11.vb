@@ -158,7 +158,7 @@ Partial Public Class ucLCA
             Dim i As New Seltator.Interface
             Dim filepath As String = System.Environment.ExpandEnvironmentVariables("%Appdata%") & "\\Seltator\\LCA2021\\LCA.xlsx"
             i.TestWriteAll(filepath, revit, plugin)
-            Dim ret As Seltator.CalculationResult2 = i.TestGetResults(filepath, revit, plugin)
+            Dim ret As IEnumerable(Of Seltator.CalculationResult) = i.TestGetResults(filepath, revit, plugin)
             Dim enviImpacts As New Dictionary(Of String, Object)
 
         Catch ex As Exception
@@ -292,8 +292,8 @@ Partial Public Class ucLCA
                 .ShowHeaderToolTip = True
                 .ShowToolTip = True
                 .ToolTipOption.ToolTipMode = ToolTipMode.Popup
-                .Style.ButtonStyle.BackColor = Color.White
-                .Style.ButtonStyle.PressedBackColor = Color.White
+                .Style.ButtonStyle.BackColor = System.Drawing.Color.White
+                .Style.ButtonStyle.PressedBackColor = System.Drawing.Color.White
                 .AllowFiltering = False
                 .AllowGrouping = True
                 .ShowGroupDropArea = False

@@ -83,15 +83,15 @@ Partial Public Class ucLCA
                     ' keeps the series default colour.
                     Select Case row.AbsoluteShareQuintile
                         Case 1
-                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(Color.FromArgb(217, 61, 0))
+                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(217, 61, 0))
                         Case 2
-                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(Color.FromArgb(254, 176, 5))
+                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(254, 176, 5))
                         Case 3
-                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(Color.FromArgb(213, 247, 7))
+                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(213, 247, 7))
                         Case 4
-                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(Color.FromArgb(118, 205, 2))
+                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(118, 205, 2))
                         Case 5
-                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(Color.FromArgb(51, 168, 0))
+                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(51, 168, 0))
                     End Select
                     Graphics.Series.Add(series1)
                     i = i + 1
@@ -168,16 +168,16 @@ Partial Public Class ucLCA
 
                     Select Case row.AbsoluteShareQuintile
                         Case 1
-                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(Color.FromArgb(217, 61, 0))
+                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(217, 61, 0))
                             series1.Styles(i).TextOffset = 10.0
                         Case 2
-                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(Color.FromArgb(254, 176, 5))
+                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(254, 176, 5))
                         Case 3
-                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(Color.FromArgb(213, 247, 7))
+                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(213, 247, 7))
                         Case 4
-                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(Color.FromArgb(118, 205, 2))
+                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(118, 205, 2))
                         Case 5
-                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(Color.FromArgb(51, 168, 0))
+                            series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(51, 168, 0))
                     End Select
                     Graphics.Series.Add(series1)
                     i = i + 1
@@ -238,7 +238,7 @@ Partial Public Class ucLCA
             ' The button caption doubles as the session state: "Login" means logged out, and any
             ' other caption means logged in.
             If tsbLogin.Text = "Login" Then
-                Dim aToken As Seltator.Interface.ApiToken = interface1.ApiLogin(username, password)
+                Dim aToken As Seltator.User = interface1.ApiLogin(username, password)
                 ' A Nothing token is treated as a rejected login.
                 If aToken Is Nothing Then
                     MessageBox.Show("Wrong username or password", "Login", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -253,7 +253,7 @@ Partial Public Class ucLCA
             Else
                 ' The caption and label reset after ApiLogout returns, whatever its result. If
                 ' ApiLogout throws, the catch runs instead and the caption stays "Logout".
-                Dim resultMessage As Seltator.Interface.ApiResult = interface1.ApiLogout()
+                Dim resultMessage As Seltator.User = interface1.ApiLogout()
                 tsbLogin.Text = "Login"
                 tslLogged.Text = ""
             End If
@@ -381,8 +381,8 @@ Partial Public Class ucLCA
                     .ShowHeaderToolTip = True
                     .ShowToolTip = True
                     .ToolTipOption.ToolTipMode = Syncfusion.WinForms.DataGrid.Enums.ToolTipMode.Default
-                    .Style.ButtonStyle.BackColor = Color.White
-                    .Style.ButtonStyle.PressedBackColor = Color.White
+                    .Style.ButtonStyle.BackColor = System.Drawing.Color.White
+                    .Style.ButtonStyle.PressedBackColor = System.Drawing.Color.White
                     .AllowFiltering = False
                     .AllowGrouping = True
                     .ShowGroupDropArea = False

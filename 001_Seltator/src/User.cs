@@ -1,0 +1,25 @@
+// Replacement for the library's missing login type (token and expiry kept in the user settings), written for this project.
+using System;
+using Seltator.Properties;
+
+namespace Seltator
+{
+    public class User
+    {
+        public string Token { get; set; }
+        public DateTime ExpiredDateTime { get; set; }
+
+        public void Save()
+        {
+            Settings.Default.key = Token;
+            Settings.Default.expired = ExpiredDateTime;
+            Settings.Default.Save();
+        }
+
+        public void Load()
+        {
+            Token = Settings.Default.key;
+            ExpiredDateTime = Settings.Default.expired;
+        }
+    }
+}
