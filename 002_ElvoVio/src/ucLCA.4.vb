@@ -288,7 +288,7 @@ Partial Public Class ucLCA
         ' is shown, including duplicates.
         additionalFields = New List(Of String)
         revitFields = New Specialized.StringCollection
-        For Each str In lbAdditional.Items
+        For Each str As Object In lbAdditional.Items
             additionalFields.Add(str.ToString)
             revitFields.Add(str.ToString)
         Next
@@ -302,7 +302,7 @@ Partial Public Class ucLCA
     Public Sub UpdateAdditionalFields2()
         additionalFields2 = New List(Of String)
         revitFields2 = New Specialized.StringCollection
-        For Each str In lbAdditional2.Items
+        For Each str As Object In lbAdditional2.Items
             additionalFields2.Add(str.ToString)
             revitFields2.Add(str.ToString)
         Next
