@@ -52,13 +52,13 @@ Module ModElements
             selectedElementClass = selectedElement.GetType().Name
             selectedElementName = selectedElement.Name
 
-            ' Walls are renamed after their type's function, such as "Exterior Walls". A blank
-            ' function gives "Unclassified Walls".
+            ' Walls are renamed after their type mark, as the take-off groups them, such as "EW
+            ' Walls". A blank mark gives "Unclassified Walls".
             If selectedElementCategory = "Walls" Then
 
                 'GET UNCLASSIFIED
                 Dim elementType As ElementType = TryCast(doc.GetElement(selectedElement.GetTypeId()), ElementType)
-                Dim unc As Parameter = elementType.Parameter(BuiltInParameter.WALL_FUNCTION_PARAM)
+                Dim unc As Parameter = elementType.Parameter(BuiltInParameter.ALL_MODEL_TYPE_MARK)
 
                 If String.IsNullOrEmpty(unc.AsValueString) Then
                     selectedElementCategory = "Unclassified Walls"
