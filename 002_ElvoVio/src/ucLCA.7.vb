@@ -218,7 +218,7 @@ Partial Public Class ucLCA
                         quant = msrs.AreaSqFt
                         typeStr = " sq ft"
                     Case "Length"
-                        quant = msrs.Length
+                        quant = msrs.LengthFt
                         typeStr = " ft"
                     Case "Pieces"
                         pieces = True
