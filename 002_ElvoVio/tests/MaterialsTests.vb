@@ -259,6 +259,7 @@ Public Class MaterialsTests
         Dim page = F.UI(Function() profile.txtPage.Text)
         Dim url = F.UI(Function() profile.llUrl.Text)
         F.UI(Sub() profile.Close())
+        Call New Seltator.Interface().ApiLogout()
         Assert.StartsWith(F.BaseUrl & "resources/2cad988e9e96f7509ea2a536", url)
         Assert.Contains("Concrete C30/37", page)
     End Sub
