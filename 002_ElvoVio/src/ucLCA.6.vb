@@ -73,7 +73,7 @@ Partial Public Class ucLCA
             ' Runs on the freshly collected categories, so every category ends up with the same
             ' Split value and earlier per-row choices are overwritten.
             For Each c As CategoryInfo In categories.Categories
-                c.Split = composite
+                c.Split = Not composite
             Next
 
             SfDataGrid1.DataSource = categories.Categories
