@@ -101,7 +101,9 @@ Public Class SettingsTests
         Return F.UI(Function() materials.Materials.Select(Function(m) m.Name).Distinct().ToList())
     End Function
 
+    ''' <summary>Default options (Building scope, objects split) and freshly collected categories.</summary>
     Private Sub ResetOptions()
+        ShowTab(F.Pane.TabSettings, F.Pane.TabOptions)
         F.UI(Sub() F.Pane.PopulateSettings())
         SetOption("Composite", False)
         SetOption("Scope", Settings.TestEnum.Building)
@@ -111,7 +113,6 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub J12_OptionsAreSavedAndScopeOrCompositeRecollectCategories()
-        ShowTab(F.Pane.TabSettings, F.Pane.TabOptions)
         ResetOptions()
         SetOption("ShowTypes", False)
         SetOption("Scope", Settings.TestEnum.Building Or Settings.TestEnum.Plumbing)
@@ -142,6 +143,8 @@ Public Class SettingsTests
                      Raise(lbAdd, "OnDragDrop", New DragEventArgs(data, 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
                  End Sub)
         Next
+        Saved.Reload()
+        Assert.Equal({"Comments", "Volume"}, Saved.revitfields.Cast(Of String).ToArray())
         F.UI(Sub()
                  lbAdd.SelectedIndex = lbAdd.Items.IndexOf("Volume")
                  Raise(lbAdd, "OnDoubleClick", EventArgs.Empty)
@@ -187,6 +190,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub J9_J15_LinksAndPhasesInTheModelTreeLimitTheTakeOff()
+        ResetOptions()
         ShowTab(F.Pane.TabModel)
         Dim tree = F.Pane.TreeView1
         Dim link = F.UI(Function() tree.Nodes(1).Nodes("Annex"))
@@ -216,6 +220,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub J16_RefreshCollectsCategoriesAndEditsReachTheirFamilies()
+        ResetOptions()
         ShowTab(F.Pane.TabCategories)
         F.UI(Sub() F.Pane.tsbCategories.PerformClick())
         Dim walls = Category("Walls")
@@ -254,8 +259,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub ScopeFlagsIncludeCategoriesByTheirIniGroup()
-        ShowTab(F.Pane.TabSettings, F.Pane.TabOptions)
-        F.UI(Sub() F.Pane.PopulateSettings())
+        ResetOptions()
         For Each scope In {Settings.TestEnum.Plumbing, Settings.TestEnum.Building Or Settings.TestEnum.ExternalAreas}
             SetOption("Scope", scope)
             F.UI(Sub() F.Pane.tsbCategories.PerformClick())
