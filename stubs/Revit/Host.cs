@@ -49,17 +49,27 @@ namespace RevitHost
             return ribbon.OnShutdown(new UIControlledApplication(uiapp.Application));
         }
 
-        /// <summary>Revit &lt;model.json&gt; [command class, ElvoVio.ShowDockableWindow by default]</summary>
+        /// <summary>Revit &lt;model.json&gt; [command class]: shows the pane as "LCA in Revit" does, then
+        /// runs the named command as its ribbon button would; the host closes when the pane is hidden.</summary>
         [STAThread]
         public static void Main(string[] args)
         {
             Application.EnableVisualStyles();
             var uiapp = Open(args[0]);
-            Run(uiapp, args.Length > 1 ? args[1] : "ElvoVio.ShowDockableWindow");
-            if (uiapp.GetDockablePane(ModPublic.dpid).IsShown())
+            Run(uiapp, "ElvoVio.ShowDockableWindow");
+            var form = Pane(new ucLCA());
+            if (args.Length > 1)
             {
-                Application.Run(Pane(new ucLCA()));
+                form.Shown += (sender, e) =>
+                {
+                    Run(uiapp, args[1]);
+                    if (!uiapp.GetDockablePane(ModPublic.dpid).IsShown())
+                    {
+                        form.Close();
+                    }
+                };
             }
+            Application.Run(form);
             Shutdown(uiapp);
         }
     }
