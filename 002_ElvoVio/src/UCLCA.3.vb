@@ -496,6 +496,8 @@ Partial Public Class ucLCA
         ProjectInfo = New Project
         ProjectInfo.Country = selectedCountryId
         ProjectInfo.BuildingType = selectedBuildingTypeId
+        selectedCountry = dictCountries.Item(selectedCountryId)
+        selectedBuildingType = dictBuildingTypes.Item(selectedBuildingTypeId)
         ProjectInfo.GrossArea = grossArea
         ProjectInfo.BenchmarkName = selectedBenchmarkName
 

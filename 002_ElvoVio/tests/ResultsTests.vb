@@ -200,7 +200,14 @@ Public Class ResultsTests
 
     <Fact>
     Public Sub TopBarShowsTheTotalAndTheBenchmarkTabGradesIt()
+        ' The saved country and building type grade the round trip of a plain load.
+        F.UI(Sub()
+                 selectedCountry = Nothing
+                 selectedBuildingType = Nothing
+                 F.Pane.PopulateProject()
+             End Sub)
         RoundTrip()
+        Assert.Matches("^[A-G]$", F.UI(Function() New BenchmarkManager().CalculateBenchmark(Benchmarks, False)))
         Dim total = F.UI(Function() ModPublic.total)
         F.UI(Sub() F.Pane.TabControl.SelectedTab = F.Pane.TabProject)
         Edit(F.Pane.PropertyGridProject, "Country", "Finland")
