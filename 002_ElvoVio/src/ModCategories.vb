@@ -123,7 +123,7 @@ Module ModCategories
                         ' keeps the unit and inclusion worked out above.
                         Dim item = iniCollection.FirstOrDefault(Function(p) p.Name = categoryName)
                         If item Is Nothing Then
-                            iniCollection.Add(New IniInfo(categoryId, categoryName, "volume", "count,area,volume", "building", True))
+                            iniCollection.Add(New IniInfo(categoryId, categoryName, "Volume", "count,area,volume", "building", True))
                         Else
                             defaultUnit = item.DefaultUnit
                             ' The scope checks can only switch inclusion on. Once includeInList is
@@ -181,7 +181,7 @@ Module ModCategories
 
                         Dim item2 = iniCollection.FirstOrDefault(Function(p) p.Name = categoryName)
                         If item2 Is Nothing Then
-                            iniCollection.Add(New IniInfo(categoryId, categoryName, "volume", "count,area,volume", "building", True))
+                            iniCollection.Add(New IniInfo(categoryId, categoryName, "Volume", "count,area,volume", "building", True))
                         Else
                             defaultUnit = item2.DefaultUnit
                             If scopeBuilding And item2.Group = "building" Then

@@ -76,7 +76,7 @@ Public Class ResultsTests
     End Sub
 
     <Fact>
-    Public Sub ResultsComeFromTheServiceInTonsAndDiaResultsWhenNoAnswer()
+    Public Sub ResultsComeFromTheServiceInTonsThenFromTheCacheAndDiaResultsWhenNoAnswer()
         Dim rows = RoundTrip()
         Assert.All(rows, Sub(r)
                              Assert.InRange(r.AbsoluteShareQuintile, 1, 5)
@@ -95,10 +95,14 @@ Public Class ResultsTests
                      F.UI(Function() F.Pane.tslTotal.Text))
         Assert.Empty(F.TakeDialogs())
 
-        ' With the service gone, the top bar's Refresh bypassing the cache gets no answer.
+        ' With the service gone, a second round trip over the same model is answered from the cache.
         Dim url = Seltator.Properties.Settings.Default.ServiceUrl
         Try
             Seltator.Properties.Settings.Default.ServiceUrl = "http://127.0.0.1:9/"
+            Dim cached = RoundTrip()
+            Assert.Equal(rows.Select(Function(r) r.ResultAbsolute).OrderBy(Function(v) v), cached.Select(Function(r) r.ResultAbsolute).OrderBy(Function(v) v))
+            Assert.Empty(F.TakeDialogs())
+            ' Bypassing the cache, the top bar's Refresh asks the service, which does not answer.
             F.UI(Sub()
                      bypassCache = True
                      F.Pane.tsbRefresh.PerformClick()
