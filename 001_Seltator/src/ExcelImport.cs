@@ -35,8 +35,9 @@ namespace Seltator
                 {
                     continue;
                 }
-                string Text(string name) => ReadText(cols.TryGetValue(name, out var c) ? row.GetCell(c) : null);
-                double Number(string name) => ReadNumber(cols.TryGetValue(name, out var c) ? row.GetCell(c) : null);
+                ICell Cell(string name) => cols.TryGetValue(name, out var c) ? row.GetCell(c) : null;
+                string Text(string name) => ReadText(Cell(name));
+                double Number(string name) => ReadNumber(Cell(name));
 
                 results.Add(new CalculationResult
                 {
@@ -54,7 +55,7 @@ namespace Seltator
                     IntensityQuintile = (int)Number("IntensityQuintile"),
                     AbsoluteShareQuintile = (int)Number("AbsoluteShareQuintile"),
                     Warning = Text("Warning"),
-                    IsValidThickness = ReadBool(cols.TryGetValue("IsValidThickness", out var vc) ? row.GetCell(vc) : null),
+                    IsValidThickness = ReadBool(Cell("IsValidThickness")),
                     Thickness = Number("Thickness"),
                     UserClassification = Text("UserClassification")
                 });
