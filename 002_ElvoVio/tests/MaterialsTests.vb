@@ -207,13 +207,9 @@ Public Class MaterialsTests
         Assert.Equal("", Row("Curtain Panels", "Glass").ResourceId)
     End Sub
 
-    ' Selects the element in the model and lets the Modify tab's title change report it.
+    ' Selects the element in the model, as the user picks it.
     Private Sub SelectInModel(id As Integer)
-        F.UI(Sub()
-                 F.UIApp.ActiveUIDocument.Selection.SetElementIds({New ElementId(id)})
-                 Dim tab = Autodesk.Windows.ComponentManager.Ribbon.Tabs.Single(Function(t) t.Id = "Modify")
-                 tab.Title = "Modify | Walls"
-             End Sub)
+        F.UI(Sub() F.UIApp.ActiveUIDocument.Selection.SetElementIds({New ElementId(id)}))
     End Sub
 
     <Fact>

@@ -124,8 +124,6 @@ Public Class ResultsTests
         Dim ids = row.Elements.Select(Function(e) e.Id).ToList()
         F.UI(Sub()
                  F.UIApp.ActiveUIDocument.Selection.SetElementIds(ids)
-                 Dim modify = Autodesk.Windows.ComponentManager.Ribbon.Tabs.First(Function(t) t.Id = "Modify")
-                 modify.Title = modify.Title
                  F.Pane.tsbResultsFind.PerformClick()
              End Sub)
         Dim picked = F.UI(Function() F.Pane.SfDataGrid3.SelectedItems.Cast(Of ResultInfo).ToList())

@@ -58,6 +58,9 @@ namespace RevitHost
             var uiapp = Open(args[0]);
             Run(uiapp, "ElvoVio.ShowDockableWindow");
             var form = Pane(new ucLCA());
+            // The model file's "selection" stands for the user's pick, made once the pane is up.
+            var selection = uiapp.ActiveUIDocument.Selection;
+            form.Shown += (sender, e) => selection.SetElementIds(selection.GetElementIds());
             if (args.Length > 1)
             {
                 form.Shown += (sender, e) =>

@@ -265,9 +265,13 @@ namespace Autodesk.Revit.UI.Selection
 
         public ICollection<ElementId> GetElementIds() => document.selection.ToList();
 
-        /// <summary>Invalid ids are dropped, so a list holding only InvalidElementId clears the selection.</summary>
-        public void SetElementIds(ICollection<ElementId> elementIds) =>
+        /// <summary>Invalid ids are dropped, so a list holding only InvalidElementId clears the selection.
+        /// As in Revit, a change of selection retitles the Modify tab.</summary>
+        public void SetElementIds(ICollection<ElementId> elementIds)
+        {
             document.selection = elementIds.Where(id => !id.Equals(ElementId.InvalidElementId)).ToList();
+            Autodesk.Windows.ComponentManager.Ribbon.Tabs.First(t => t.Id == "Modify").Title = "Modify";
+        }
     }
 }
 
