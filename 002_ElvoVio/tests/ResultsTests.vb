@@ -76,6 +76,20 @@ Public Class ResultsTests
     End Sub
 
     <Fact>
+    Public Sub ALoginEditSavesWithoutBlankingTheSettingsItOnlyRead()
+        Dim saved = ElvoVio.My.MySettings.Default
+        saved.Reload()
+        ' The stored file keeps no line break after the default "Metric", so units is compared trimmed.
+        Dim read = Function() {saved.country, saved.buildingtype, saved.units.Trim()}
+        Dim before = read()
+        Assert.DoesNotContain("", before)
+        F.UI(Sub() F.Pane.TabControl.SelectedTab = F.Pane.TabLogin)
+        Edit(F.Pane.PropertyGridLogin, "UserName", PaneFixture.UserName)
+        saved.Reload()
+        Assert.Equal(before, read())
+    End Sub
+
+    <Fact>
     Public Sub ResultsComeFromTheServiceInTonsThenFromTheCacheAndDiaResultsWhenNoAnswer()
         Dim rows = RoundTrip()
         Assert.All(rows, Sub(r)
