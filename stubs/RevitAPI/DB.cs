@@ -90,8 +90,9 @@ namespace Autodesk.Revit.DB
         public View ActiveView { get; internal set; }
         public BindingMap ParameterBindings { get; } = new BindingMap();
 
+        /// <summary>As in the host program, a null id throws and an id of no element gives null.</summary>
         public Element GetElement(ElementId id) =>
-            id != null && byId.TryGetValue(id.IntegerValue, out var element) ? element : null;
+            byId.TryGetValue((id ?? throw new ArgumentNullException(nameof(id))).IntegerValue, out var element) ? element : null;
 
         internal void Add(Element element)
         {
@@ -261,6 +262,9 @@ namespace Autodesk.Revit.DB
 
         public TransactionStatus Start()
         {
+            // As in the host program, a transaction cannot start while another is open.
+            if (document.openTransactions > 0)
+                throw new InvalidOperationException("Starting a new transaction is not permitted while another transaction is open.");
             document.openTransactions++;
             return status = TransactionStatus.Started;
         }
