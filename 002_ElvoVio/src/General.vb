@@ -220,8 +220,7 @@ End Class
 ''' </summary>
 Public Class CategoryInfo
     Implements INotifyPropertyChanged
-    Public Event PropertyChanged As PropertyChangedEventHandler
-    Private Event INotifyPropertyChanged_PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
+    Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
     ''' <summary>
     ''' Besides notifying the grid, every change made through here sets the shared scopeChanged
@@ -442,8 +441,7 @@ End Class
 ''' </summary>
 Public Class FamilyInfo
     Implements INotifyPropertyChanged
-    Public Event PropertyChanged As PropertyChangedEventHandler
-    Private Event INotifyPropertyChanged_PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
+    Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
     ''' <summary>
     ''' Works like the CategoryInfo handler: Unit, Included and Split edits set scopeChanged, while
@@ -543,8 +541,7 @@ End Class
 ''' </summary>
 Public Class MaterialsInfo
     Implements INotifyPropertyChanged
-    Public Event PropertyChanged As PropertyChangedEventHandler
-    Private Event INotifyPropertyChanged_PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
+    Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
     ''' <summary>
     ''' Unlike the category and family rows, a change here does not touch scopeChanged. Only

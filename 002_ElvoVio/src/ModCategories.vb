@@ -147,71 +147,69 @@ Module ModCategories
                         End If
                         revitFamilies.Add(New FamilyInfo(categoryId, kvP.Key, categoryDescription, defaultUnit, includeInList, bypassSettings, familyCount))
                     Next
-                    categories.Categories.Add(New CategoryInfo(revitCategory, categoryId, categoryName, defaultUnit, includeInList, bypassSettings, categoryInstanceCount, revitFamilies))
-                Else
-                    Dim categoryInstanceCount2 = 0
-                    ' This branch runs when the category has no loadable family types, as with
-                    ' system families. Instances are then grouped by type name instead of family
-                    ' name.
-                    Dim fiList = (New FilteredElementCollector(doc).OfCategory(cat).WhereElementIsNotElementType).ToList
-                    For Each item As Element In fiList
-                        Dim familyName As String = "Default"
-                        Dim familyInfoItem As FamilyInfo
-                        Try
-                            Dim typeId As ElementId = item.GetTypeId
-                            ' An instance with no type makes GetElement return Nothing, so reading
-                            ' Name throws. The catch then files the instance under "Default".
-                            Dim elemType As ElementType = DirectCast(doc.GetElement(typeId), ElementType)
-                            familyName = elemType.Name
-                        Catch ex As Exception
-                            familyName = "Default"
-                        End Try
-
-                        ' This matches only when the category name is exactly "Walls". The
-                        ' description comes from the instance that first creates a family entry,
-                        ' and later instances of that family do not change it.
-                        If categoryName = "Walls" Then
-                            Dim typeId As ElementId = item.GetTypeId
-                            Dim elemType As ElementType = TryCast(doc.GetElement(typeId), ElementType)
-                            Dim strP As Parameter = elemType.Parameter(BuiltInParameter.WALL_FUNCTION_PARAM)
-                            ' An empty wall function is stored as "Unclassified" rather than left
-                            ' blank.
-                            If String.IsNullOrEmpty(strP.AsValueString()) Then categoryDescription = "Unclassified" Else categoryDescription = strP.AsValueString()
-                        End If
-
-                        Dim item2 = iniCollection.FirstOrDefault(Function(p) p.Name = categoryName)
-                        If item2 Is Nothing Then
-                            iniCollection.Add(New IniInfo(categoryId, categoryName, "Volume", "count,area,volume", "building", True))
-                        Else
-                            defaultUnit = item2.DefaultUnit
-                            If scopeBuilding And item2.Group = "building" Then
-                                includeInList = True
-                            End If
-                            If scopeExternal And item2.Group = "external" Then
-                                includeInList = True
-                            End If
-                            If scopeMechanical And item2.Group = "mechanical" Then
-                                includeInList = True
-                            End If
-                            If scopePiping And item2.Group = "plumbingAndPiping" Then
-                                includeInList = True
-                            End If
-                            If scopeElectrical And item2.Group = "electrical" Then
-                                includeInList = True
-                            End If
-                        End If
-                        familyInfoItem = revitFamilies.FirstOrDefault(Function(p) p.Name = familyName)
-                        If familyInfoItem Is Nothing Then
-                            revitFamilies.Add(New FamilyInfo(categoryId, familyName, categoryDescription, defaultUnit, includeInList, bypassSettings, 1))
-                        Else
-                            ' Instances with the same type name share one entry, and its count
-                            ' grows by one for each.
-                            familyInfoItem.Count += 1
-                        End If
-                        categoryInstanceCount2 += 1
-                    Next
-                    categories.Categories.Add(New CategoryInfo(revitCategory, categoryId, categoryName, defaultUnit, includeInList, bypassSettings, categoryInstanceCount2, revitFamilies))
                 End If
+                Dim categoryInstanceCount2 = categoryInstanceCount
+                ' The other instances of the category, as those of system families, are grouped
+                ' by type name instead of family name. Family instances counted above by their
+                ' family are left out here.
+                Dim fiList = (New FilteredElementCollector(doc).OfCategory(cat).WhereElementIsNotElementType).Where(Function(e) Not (TypeOf e Is FamilyInstance AndAlso dict.ContainsKey(CType(e, FamilyInstance).Symbol.Family.Name))).ToList
+                For Each item As Element In fiList
+                    Dim familyName As String = "Default"
+                    Dim familyInfoItem As FamilyInfo
+                    Try
+                        Dim typeId As ElementId = item.GetTypeId
+                        ' An instance with no type makes GetElement return Nothing, so reading
+                        ' Name throws. The catch then files the instance under "Default".
+                        Dim elemType As ElementType = DirectCast(doc.GetElement(typeId), ElementType)
+                        familyName = elemType.Name
+                    Catch ex As Exception
+                        familyName = "Default"
+                    End Try
+
+                    ' This matches only when the category name is exactly "Walls". The
+                    ' description comes from the instance that first creates a family entry,
+                    ' and later instances of that family do not change it.
+                    If categoryName = "Walls" Then
+                        Dim typeId As ElementId = item.GetTypeId
+                        Dim elemType As ElementType = TryCast(doc.GetElement(typeId), ElementType)
+                        Dim strP As Parameter = elemType?.Parameter(BuiltInParameter.WALL_FUNCTION_PARAM)
+                        ' An empty or missing wall function is stored as "Unclassified" rather
+                        ' than left blank.
+                        If strP Is Nothing OrElse String.IsNullOrEmpty(strP.AsValueString()) Then categoryDescription = "Unclassified" Else categoryDescription = strP.AsValueString()
+                    End If
+
+                    Dim item2 = iniCollection.FirstOrDefault(Function(p) p.Name = categoryName)
+                    If item2 Is Nothing Then
+                        iniCollection.Add(New IniInfo(categoryId, categoryName, "Volume", "count,area,volume", "building", True))
+                    Else
+                        defaultUnit = item2.DefaultUnit
+                        If scopeBuilding And item2.Group = "building" Then
+                            includeInList = True
+                        End If
+                        If scopeExternal And item2.Group = "external" Then
+                            includeInList = True
+                        End If
+                        If scopeMechanical And item2.Group = "mechanical" Then
+                            includeInList = True
+                        End If
+                        If scopePiping And item2.Group = "plumbingAndPiping" Then
+                            includeInList = True
+                        End If
+                        If scopeElectrical And item2.Group = "electrical" Then
+                            includeInList = True
+                        End If
+                    End If
+                    familyInfoItem = revitFamilies.FirstOrDefault(Function(p) p.Name = familyName)
+                    If familyInfoItem Is Nothing Then
+                        revitFamilies.Add(New FamilyInfo(categoryId, familyName, categoryDescription, defaultUnit, includeInList, bypassSettings, 1))
+                    Else
+                        ' Instances with the same type name share one entry, and its count
+                        ' grows by one for each.
+                        familyInfoItem.Count += 1
+                    End If
+                    categoryInstanceCount2 += 1
+                Next
+                categories.Categories.Add(New CategoryInfo(revitCategory, categoryId, categoryName, defaultUnit, includeInList, bypassSettings, categoryInstanceCount2, revitFamilies))
                 ' Both parameter lists are re-sorted after each category, so they stay sorted even
                 ' if a later category fails.
                 revitParameters.Sort()

@@ -47,36 +47,38 @@ Module ModColoring
                     Case Else
                         paintColor = System.Drawing.Color.Gray
                 End Select
-                ' Material is matched on both Class and Name. With no match, FirstOrDefault gives
-                ' Nothing, the next access throws, and the catch stops all remaining results.
+                ' Material is matched on both Class and Name. A result with no match colours
+                ' nothing and the next result is taken.
                 Dim correspondingDbMaterial = materials.Materials.FirstOrDefault(Function(p) p.Class = res.Class AndAlso p.Name = res.Material)
+                If correspondingDbMaterial Is Nothing Then Continue For
                 Dim eles As New List(Of Element)
                 eles = correspondingDbMaterial.Elements
 
                 ' One transaction per result, so an exception on a later result leaves the earlier
-                ' colouring committed.
-                Dim t = New Transaction(doc)
+                ' colouring committed and the result's own transaction rolled back.
+                Using t = New Transaction(doc)
 
-                t.Start("ChangeColor")
+                    t.Start("ChangeColor")
 
-                ' On reset this default settings object is applied unchanged, clearing any
-                ' override on these elements.
-                Dim ogs As New OverrideGraphicSettings()
+                    ' On reset this default settings object is applied unchanged, clearing any
+                    ' override on these elements.
+                    Dim ogs As New OverrideGraphicSettings()
 
-                If resetOverrides = False Then
-                    ' Only the RGB channels carry over; the System.Drawing alpha is dropped.
-                    Dim drawingColor As New Color(paintColor.R, paintColor.G, paintColor.B)
-                    ogs.SetProjectionFillColor(drawingColor)
-                    ogs.SetProjectionFillPatternVisible(True)
-                    ogs.SetProjectionFillPatternId(solidFillId)
-                End If
+                    If resetOverrides = False Then
+                        ' Only the RGB channels carry over; the System.Drawing alpha is dropped.
+                        Dim drawingColor As New Color(paintColor.R, paintColor.G, paintColor.B)
+                        ogs.SetProjectionFillColor(drawingColor)
+                        ogs.SetProjectionFillPatternVisible(True)
+                        ogs.SetProjectionFillPatternId(solidFillId)
+                    End If
 
-                ' Overrides are view-specific and touch only the active view.
-                For Each id In eles
-                    doc.ActiveView.SetElementOverrides(id.Id, ogs)
-                Next
+                    ' Overrides are view-specific and touch only the active view.
+                    For Each id In eles
+                        doc.ActiveView.SetElementOverrides(id.Id, ogs)
+                    Next
 
-                t.Commit()
+                    t.Commit()
+                End Using
             Next
 
         Catch ex As Exception
@@ -127,27 +129,29 @@ Module ModColoring
                         paintColor = System.Drawing.Color.Gray
                 End Select
                 Dim correspondingDbMaterial = materials.Materials.FirstOrDefault(Function(p) p.Class = res.Class AndAlso p.Name = res.Material)
+                If correspondingDbMaterial Is Nothing Then Continue For
                 Dim eles As New List(Of Element)
                 eles = correspondingDbMaterial.Elements
 
-                Dim t = New Transaction(doc)
+                Using t = New Transaction(doc)
 
-                t.Start("ChangeColor")
+                    t.Start("ChangeColor")
 
-                Dim ogs As New OverrideGraphicSettings()
+                    Dim ogs As New OverrideGraphicSettings()
 
-                If resetOverrides = False Then
-                    Dim drawingColor As New Color(paintColor.R, paintColor.G, paintColor.B)
-                    ogs.SetProjectionFillColor(drawingColor)
-                    ogs.SetProjectionFillPatternVisible(True)
-                    ogs.SetProjectionFillPatternId(solidFillId)
-                End If
+                    If resetOverrides = False Then
+                        Dim drawingColor As New Color(paintColor.R, paintColor.G, paintColor.B)
+                        ogs.SetProjectionFillColor(drawingColor)
+                        ogs.SetProjectionFillPatternVisible(True)
+                        ogs.SetProjectionFillPatternId(solidFillId)
+                    End If
 
-                For Each id In eles
-                    doc.ActiveView.SetElementOverrides(id.Id, ogs)
-                Next
+                    For Each id In eles
+                        doc.ActiveView.SetElementOverrides(id.Id, ogs)
+                    Next
 
-                t.Commit()
+                    t.Commit()
+                End Using
             Next
 
         Catch ex As Exception

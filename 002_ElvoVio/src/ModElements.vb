@@ -136,39 +136,44 @@ Module ModElements
                     Dim panelId As ElementId = NewWall.CurtainGrid.GetPanelIds().FirstOrDefault()
                     Dim mullionId As ElementId = NewWall.CurtainGrid.GetMullionIds().FirstOrDefault()
 
-                    Dim pa As Panel = TryCast(doc.GetElement(panelId), Panel)
-                    Dim mu As Mullion = TryCast(doc.GetElement(mullionId), Mullion)
-
-                    'PANEL
-                    selectedElementCategory = pa.Category.Name
-                    selectedElementClass = pa.GetType().Name
-                    selectedElementName = pa.Name
-
-                    'GET TYPE
-                    Dim elementTypeId As ElementId = pa.GetTypeId()
-                    Dim elementType As ElementType = TryCast(doc.GetElement(elementTypeId), ElementType)
+                    ' A grid without panels or mullions gives no id, and a first panel that is
+                    ' not a Panel, such as an embedded wall or a door, gives Nothing: that part is
+                    ' then left out.
+                    Dim pa As Panel = If(panelId Is Nothing, Nothing, TryCast(doc.GetElement(panelId), Panel))
+                    Dim mu As Mullion = If(mullionId Is Nothing, Nothing, TryCast(doc.GetElement(mullionId), Mullion))
 
                     If pa IsNot Nothing Then
+                        'PANEL
+                        selectedElementCategory = pa.Category.Name
+                        selectedElementClass = pa.GetType().Name
+                        selectedElementName = pa.Name
+
+                        'GET TYPE
+                        Dim elementTypeId As ElementId = pa.GetTypeId()
+                        Dim elementType As ElementType = TryCast(doc.GetElement(elementTypeId), ElementType)
+
                         'GET FAMILY
                         Dim fam As Family = pa.Symbol.Family
                         selectedElementFamily = fam.Name
                         selectedElementType = elementType.Name
+
+                        For Each elementId2 As ElementId In pa.GetMaterialIds(False)
+                            m = TryCast(doc.GetElement(elementId2), Material)
+                            selectedElementMaterials.Add(m.Name)
+                        Next
                     End If
 
-                    For Each elementId2 As ElementId In pa.GetMaterialIds(False)
-                        m = TryCast(doc.GetElement(elementId2), Material)
-                        selectedElementMaterials.Add(m.Name)
-                    Next
+                    If mu IsNot Nothing Then
+                        'MULLION
+                        selectedElementCategory2 = mu.Category.Name
+                        selectedElementClass2 = mu.GetType().Name
+                        selectedElementName2 = mu.Name
 
-                    'MULLION
-                    selectedElementCategory2 = mu.Category.Name
-                    selectedElementClass2 = mu.GetType().Name
-                    selectedElementName2 = mu.Name
-
-                    For Each elementId2 As ElementId In mu.GetMaterialIds(False)
-                        m = TryCast(doc.GetElement(elementId2), Material)
-                        selectedElementMaterials.Add(m.Name)
-                    Next
+                        For Each elementId2 As ElementId In mu.GetMaterialIds(False)
+                            m = TryCast(doc.GetElement(elementId2), Material)
+                            selectedElementMaterials.Add(m.Name)
+                        Next
+                    End If
 
                 End If
             End If

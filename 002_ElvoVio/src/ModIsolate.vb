@@ -42,9 +42,10 @@ Module ModIsolate
             End Using
 
             Using transact As Transaction = New Transaction(uiDocument.Document, "Temporary isolate elements")
-                transact.Start()
+                ' Likewise started and committed here only when no transaction is open.
+                If Not uiDocument.Document.IsModifiable Then transact.Start()
                 activeView.IsolateElementsTemporary(elements.Select(Function(el) el.Id).ToList())
-                transact.Commit()
+                If (transact.GetStatus() = TransactionStatus.Started) Then transact.Commit()
 
             End Using
             uiDocument.RefreshActiveView()

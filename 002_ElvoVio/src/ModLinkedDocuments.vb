@@ -21,9 +21,8 @@ Module ModLinkedDocuments
             dictLinkedDocuments = New Dictionary(Of String, Document)
             For Each Document As Document In app.Documents
                 If Not Document.IsLinked = True Then Continue For
-                ' Add throws on a repeated title; the empty catch swallows it, so the dictionary
-                ' keeps only the documents added before that one.
-                dictLinkedDocuments.Add(Document.Title, Document)
+                ' A repeated title keeps the first document of that title.
+                If Not dictLinkedDocuments.ContainsKey(Document.Title) Then dictLinkedDocuments.Add(Document.Title, Document)
             Next
         Catch ex As Exception
 

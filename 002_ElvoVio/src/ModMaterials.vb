@@ -80,13 +80,17 @@ Module ModMaterials
 
                         revitFamily = "System"
                         revitCategory = ""
+                        revitType = ""
+                        familyName = ""
 
                         Dim famInst As FamilyInstance = TryCast(element, FamilyInstance)
 
+                        ' Types are looked up in the element's own document, which for an element
+                        ' of a selected linked document is not the host document.
                         If Not famInst Is Nothing Then
                             Dim fam As Family = famInst.Symbol.Family
                             Dim eltId As ElementId = element.GetTypeId()
-                            Dim eltType As ElementType = TryCast(doc.GetElement(eltId), ElementType)
+                            Dim eltType As ElementType = TryCast(element.Document.GetElement(eltId), ElementType)
                             revitFamily = fam.Name
                             revitType = eltType.Name
                             ' Family instances take their structural material type from the
@@ -262,7 +266,7 @@ Module ModMaterials
                                 ' and then to inches: 0.5 ft gives 152 mm and 5.98 in.
                                 If category.Name = "Doors" Or category.Name = "Structural Foundations" Then
                                     Dim eltTypeId As ElementId = element.GetTypeId()
-                                    Dim eltType As ElementType = TryCast(doc.GetElement(eltTypeId), ElementType)
+                                    Dim eltType As ElementType = TryCast(element.Document.GetElement(eltTypeId), ElementType)
                                     Dim thicknessParameter = eltType.LookupParameter("Thickness")
                                     If Not thicknessParameter Is Nothing Then
                                         thickness = Math.Round(thicknessParameter.AsDouble * 304.8, 0)
@@ -272,7 +276,7 @@ Module ModMaterials
                                 End If
                                 If category.Name = "Walls" Then
                                     Dim eltTypeId As ElementId = element.GetTypeId()
-                                    Dim eltType As ElementType = TryCast(doc.GetElement(eltTypeId), ElementType)
+                                    Dim eltType As ElementType = TryCast(element.Document.GetElement(eltTypeId), ElementType)
                                     Dim thicknessParameter = eltType.LookupParameter("Width")
                                     If Not thicknessParameter Is Nothing Then
                                         thickness = Math.Round(thicknessParameter.AsDouble * 304.8, 0)
@@ -288,7 +292,7 @@ Module ModMaterials
                                 ' Names are compared after removing underscores, trimming and
                                 ' lowercasing, so "Air_" and " AIR" both match "air".
                                 If excludedCategories.Contains(materialName.Trim.ToLower) Then
-                                    Exit For
+                                    Continue For
                                 End If
 
                                 Dim categoryName As String = element.Category.Name
@@ -299,7 +303,7 @@ Module ModMaterials
                                 ' mappings must carry this name.
                                 If category.Name = "Walls" Then
                                     Dim eltTypeId As ElementId = element.GetTypeId()
-                                    Dim eltType As ElementType = TryCast(doc.GetElement(eltTypeId), ElementType)
+                                    Dim eltType As ElementType = TryCast(element.Document.GetElement(eltTypeId), ElementType)
                                     Dim catParam As Parameter = eltType.Parameter(BuiltInParameter.ALL_MODEL_TYPE_MARK)
                                     If (String.IsNullOrEmpty(catParam.AsValueString)) Then
                                         categoryName = "Unclassified Walls"
@@ -423,7 +427,7 @@ Module ModMaterials
                                         materialName = materialName.Replace("_", "")
 
                                         If excludedCategories.Contains(materialName.Trim.ToLower) Then
-                                            Exit For
+                                            Continue For
                                         End If
 
                                         Dim categoryName As String = element.Category.Name
@@ -493,7 +497,7 @@ Module ModMaterials
                                         ' the layer set it.
                                         If category.Name = "Structural Foundations" Then
                                             Dim eltTypeId As ElementId = element.GetTypeId()
-                                            Dim eltType As ElementType = TryCast(doc.GetElement(eltTypeId), ElementType)
+                                            Dim eltType As ElementType = TryCast(element.Document.GetElement(eltTypeId), ElementType)
                                             Dim thicknessParameter = eltType.LookupParameter("Thickness")
                                             Dim foundationThicknessParameter = eltType.LookupParameter("Foundation Thickness")
                                             If Not thicknessParameter Is Nothing Then
@@ -510,7 +514,7 @@ Module ModMaterials
                                         ' thickness.
                                         If category.Name = "Doors" Then
                                             Dim eltTypeId As ElementId = element.GetTypeId()
-                                            Dim eltType As ElementType = TryCast(doc.GetElement(eltTypeId), ElementType)
+                                            Dim eltType As ElementType = TryCast(element.Document.GetElement(eltTypeId), ElementType)
                                             Dim thicknessParameter = eltType.LookupParameter("Thickness")
                                             If Not thicknessParameter Is Nothing Then
                                                 thickness = Math.Round(thicknessParameter.AsDouble * 304.8, 0)
@@ -520,7 +524,7 @@ Module ModMaterials
 
                                         If category.Name = "Walls" Then
                                             Dim eltTypeId As ElementId = element.GetTypeId()
-                                            Dim eltType As ElementType = TryCast(doc.GetElement(eltTypeId), ElementType)
+                                            Dim eltType As ElementType = TryCast(element.Document.GetElement(eltTypeId), ElementType)
                                             Dim catParam As Parameter = eltType.Parameter(BuiltInParameter.ALL_MODEL_TYPE_MARK)
                                             If (String.IsNullOrEmpty(catParam.AsValueString)) Then
                                                 categoryName = "Unclassified Walls"
@@ -833,7 +837,7 @@ Module ModMaterials
             If Not famInst Is Nothing Then
                 Dim fam As Family = famInst.Symbol.Family
                 Dim eltTypeId As ElementId = elem.GetTypeId()
-                Dim eltType As ElementType = TryCast(doc.GetElement(eltTypeId), ElementType)
+                Dim eltType As ElementType = TryCast(elem.Document.GetElement(eltTypeId), ElementType)
                 revitFamily = fam.Name
                 typeName = eltType.Name
                 revitCategory = fam.StructuralMaterialType.ToString

@@ -13,7 +13,7 @@ Module ModSystemMaterials
     Public Function GetSystemFamily(e As Element, doc As Document) As KeyValuePair(Of String, String)
         Try
             Dim typeId As ElementId = e.GetTypeId()
-            Dim type As ElementType = DirectCast(doc.GetElement(typeId), ElementType)
+            Dim type As ElementType = DirectCast(e.Document.GetElement(typeId), ElementType)
             Dim pName As String = type.FamilyName
             Return New KeyValuePair(Of String, String)(pName, type.Name)
         Catch ex As Exception

@@ -20,7 +20,8 @@ Public Class extHandler
 
         RevitUIApplication = app
         Dim uidoc As UIDocument = app.ActiveUIDocument
-        Dim doc As Document = uidoc.Document
+        ' With no project open there is no active document, and doc is Nothing.
+        Dim doc As Document = uidoc?.Document
 
         SetForegroundWindow(GetForegroundWindow())
 

@@ -224,21 +224,24 @@ Partial Public Class ucLCA
     End Sub
 
     Private Sub lbRevit_MouseDown(sender As Object, e As MouseEventArgs) Handles lbRevit.MouseDown
-        ' Only an empty list is guarded here.
+        ' An empty list, and a press below the last item (index -1), start no drag.
         If lbRevit.Items.Count = 0 Then Exit Sub
         Dim index As Integer = lbRevit.IndexFromPoint(e.X, e.Y)
+        If index < 0 Then Exit Sub
         Dim str As String = lbRevit.Items(index).ToString
         DoDragDrop(str, DragDropEffects.Copy)
     End Sub
     Private Sub lbRevit2_MouseDown(sender As Object, e As MouseEventArgs) Handles lbRevit2.MouseDown
         If lbRevit2.Items.Count = 0 Then Exit Sub
         Dim index As Integer = lbRevit2.IndexFromPoint(e.X, e.Y)
+        If index < 0 Then Exit Sub
         Dim str As String = lbRevit2.Items(index).ToString
         DoDragDrop(str, DragDropEffects.Copy)
     End Sub
 
     Private Sub lbAdditional_DragEnter(sender As Object, e As DragEventArgs) Handles lbAdditional.DragEnter
-        e.Effect = DragDropEffects.Copy
+        ' Only text, a parameter name, can be dropped.
+        If e.Data.GetDataPresent(DataFormats.StringFormat) Then e.Effect = DragDropEffects.Copy
     End Sub
 
     Private Sub lbAdditional_DragDrop(sender As Object, e As DragEventArgs) Handles lbAdditional.DragDrop
@@ -262,7 +265,7 @@ Partial Public Class ucLCA
     End Sub
 
     Private Sub lbAdditional2_DragEnter(sender As Object, e As DragEventArgs) Handles lbAdditional2.DragEnter
-        e.Effect = DragDropEffects.Copy
+        If e.Data.GetDataPresent(DataFormats.StringFormat) Then e.Effect = DragDropEffects.Copy
     End Sub
 
     Private Sub lbAdditional2_DragDrop(sender As Object, e As DragEventArgs) Handles lbAdditional2.DragDrop

@@ -106,8 +106,9 @@ Partial Public Class ucLCA
             closeDropdowns()
 
             ' The full catalogue is restored here, and the selection resets that follow raise
-            ' their own change events.
+            ' their own change events, which filter without the countries cleared first.
             ResourceCollection = allResourceCollection
+            CountryFilter = New List(Of String)
 
             cbEpd.SelectedIndex = 0
             cbMaterial.SelectedIndex = 0
@@ -116,7 +117,6 @@ Partial Public Class ucLCA
 
             MaterialFilter = ""
             EnvironmentFilter = ""
-            CountryFilter = New List(Of String)
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "ClearFilters")

@@ -285,14 +285,13 @@ Partial Public Class ucLCA
     Private Sub SfDataGrid2_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles SfDataGrid2.SelectionChanged
         Dim grid As SfDataGrid = CType(e.OriginalSender, SfDataGrid)
         Dim selection As ObservableCollection(Of Object) = grid.SelectedItems
-        ' When the selection is cleared SelectedItem is Nothing; the exception is swallowed before
-        ' selectedElements is rebuilt, so the previous list stays.
+        ' When the selection is cleared SelectedItem is Nothing, and the mapping id and name are blank.
         Dim msrs As MaterialInfo = grid.SelectedItem
         Try
             ' The mapping id and name come from the current item, while the element list gathers
             ' the elements of every selected row.
-            lcaId = msrs.ResourceId
-            lcaName = msrs.MappedMaterial
+            lcaId = If(msrs?.ResourceId, "")
+            lcaName = If(msrs?.MappedMaterial, "")
 
             selectedElements = New List(Of Autodesk.Revit.DB.Element)
             For Each item As MaterialInfo In selection

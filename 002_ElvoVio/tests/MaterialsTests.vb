@@ -1,6 +1,9 @@
 ' Materials tab: take-off, resource filters, mapping, find, isolate, LCA profile, database refresh.
+Imports System.IO
+Imports System.Reflection
 Imports System.Windows.Forms
 Imports Autodesk.Revit.DB
+Imports Autodesk.Revit.UI
 Imports ElvoVio
 Imports Syncfusion.WinForms.DataGrid
 
@@ -12,8 +15,9 @@ Public Class MaterialsTests
         F = fixture
     End Sub
 
-    ''' <summary>Opens the Materials tab and runs "Refresh materials" with every category at its defaults.</summary>
-    Private Sub TakeOff(Optional prepare As Action = Nothing)
+    ''' <summary>Opens the Materials tab and runs "Refresh materials" with every category at its defaults;
+    ''' returns the dialogs the pane showed.</summary>
+    Private Function TakeOff(Optional prepare As Action = Nothing) As List(Of String)
         F.UI(Sub()
                  F.Pane.TabControl.SelectedTab = F.Pane.TabCategories
                  F.Pane.tsbCategories.PerformClick()
@@ -23,8 +27,8 @@ Public Class MaterialsTests
                  F.Pane.TabControl.SelectedTab = F.Pane.TabMaterials
                  F.Pane.tsbMaterials.PerformClick()
              End Sub)
-        F.TakeDialogs()
-    End Sub
+        Return F.TakeDialogs()
+    End Function
 
     Private Function Row(category As String, name As String) As MaterialInfo
         Return F.UI(Function() materials.Materials.Single(Function(m) m.Category = category AndAlso m.Name = name))
@@ -132,6 +136,40 @@ Public Class MaterialsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TakeOffKeepsSystemWallsBesideAFamilyWhatFollowsAnExcludedNameAndLinkedTypes()
+        ' A model of its own and its link (tests/model/edge.json), the active document for this test.
+        Dim edge As New UIApplication(New Autodesk.Revit.ApplicationServices.Application())
+        edge.OpenAndActivateDocument(Path.Combine(F.RepoRoot, "002_ElvoVio", "tests", "model", "edge.json"))
+        Dim link = edge.Application.Documents.Cast(Of Document).Single(Function(d) d.IsLinked)
+        Try
+            F.UI(Sub() UIApplication.Current = edge)
+            TakeOff(Sub()
+                        For Each family In categories.Categories.Single(Function(c) c.Name = "Floors").Families
+                            family.Split = False
+                        Next
+                        selectedLinkedDocuments = New List(Of Document) From {link}
+                    End Sub)
+            ' The loaded wall family and the system wall type, which has no function, are both counted.
+            Dim walls = F.UI(Function() categories.Categories.Single(Function(c) c.Name = "Walls"))
+            Assert.Equal({"Precast Wall Panel/", "Cavity Wall/Unclassified"}, walls.Families.Select(Function(x) x.Name & "/" & x.Func))
+            Assert.Equal(2, walls.Count)
+            ' The wall's air layer is left out, its brick after it is not.
+            Assert.Equal(100.0, Row("CA Walls", "Brick").Thickness)
+            ' The unsplit floor named Air is left out, the floors after it are not; the one without a type has none.
+            Assert.Equal("Slab 200", Row("Floors", "Slab 200").Type)
+            Assert.Equal("", F.UI(Function() materials.Materials.Single(Function(m) m.Elements.Any(Function(e) e.Id.IntegerValue = 305)).Type))
+            ' Linked elements take their family, type and type mark from their own model.
+            Dim column = Row("Structural Columns", "Concrete C25/30")
+            Assert.Equal({"Concrete-Round-Column", "D300"}, {column.Family, column.Type})
+            Dim wall = Row("LW Walls", "Concrete C25/30")
+            Assert.Equal({"Basic Wall", "Linked Wall"}, {wall.Family, wall.Type})
+        Finally
+            F.UI(Sub() UIApplication.Current = F.UIApp)
+            TakeOff()
+        End Try
+    End Sub
+
     Private Function ResourceNames() As List(Of String)
         Return F.UI(Function() ResourceCollection.Select(Function(r) r.ResourceItem).ToList())
     End Function
@@ -164,6 +202,14 @@ Public Class MaterialsTests
                      Invoke(F.Pane.cbCountries, "OnValidating", New System.ComponentModel.CancelEventArgs())
                  End Sub)
             Assert.Equal({"Aluminium profile, extruded, 1.2 kg/m", "Bitumen roofing membrane, 2 layers", "Clay brick masonry", "Door, internal, generic", "Plasterboard, 15 mm", "Sawn timber, softwood, kiln dried"}, ResourceNames())
+            ' Clear filters with the countries still checked and an EPD picked leaves no filter behind.
+            F.UI(Sub()
+                     Pick(F.Pane.cbEpd, "IBU")
+                     F.Pane.ClearFilters()
+                 End Sub)
+            Dim cleared = ResourceNames()
+            F.UI(Sub() F.Pane.ApplyFilter(True))
+            Assert.Equal(ResourceNames(), cleared)
             ' The domain filter (Settings, LCA database): the EPD domain leaves the resources carrying it.
             F.UI(Sub()
                      F.Pane.cbCountries.CheckedItems.Clear()
@@ -212,17 +258,40 @@ Public Class MaterialsTests
         F.UI(Sub() F.UIApp.ActiveUIDocument.Selection.SetElementIds({New ElementId(id)}))
     End Sub
 
+    ' Picks the element in the model and runs "Find matching rows"; returns the selected rows as category/name.
+    Private Function Find(id As Integer) As List(Of String)
+        SelectInModel(id)
+        F.UI(Sub() F.Pane.tsbMaterialsFind.PerformClick())
+        Assert.Empty(F.TakeDialogs())
+        Return F.UI(Function() F.Pane.SfDataGrid2.SelectedItems.Cast(Of MaterialInfo).Select(Function(m) m.Category & "/" & m.Name).OrderBy(Function(n) n).ToList())
+    End Function
+
     <Fact>
     Public Sub FindMatchingRowsSelectsTheRowsOfTheElementPickedInTheModel()
         TakeOff()
-        SelectInModel(301)
-        F.UI(Sub() F.Pane.tsbMaterialsFind.PerformClick())
-        Assert.Empty(F.TakeDialogs())
-        Dim selected = F.UI(Function() F.Pane.SfDataGrid2.SelectedItems.Cast(Of MaterialInfo).Select(Function(m) m.Category & "/" & m.Name).OrderBy(Function(n) n).ToList())
-        Assert.Equal({"EW Walls/Brick", "EW Walls/Concrete C30/37", "EW Walls/Mineral wool insulation"}, selected)
+        Assert.Equal({"EW Walls/Brick", "EW Walls/Concrete C30/37", "EW Walls/Mineral wool insulation"}, Find(301))
         ' The group holding them is the one expanded.
         Dim visible = F.UI(Function() Enumerable.Range(1, F.Pane.SfDataGrid2.TableControl.RowCount).Select(Function(r) DataGridIndexResolver.ResolveToRecordIndex(F.Pane.SfDataGrid2.TableControl, r)).Where(Function(i) i >= 0).Select(Function(i) CType(F.Pane.SfDataGrid2.View.Records(i).Data, MaterialInfo).Category).Distinct().ToList())
         Assert.Equal({"EW Walls"}, visible)
+    End Sub
+
+    <Fact>
+    Public Sub FindMatchingRowsOfACurtainWallWithoutMullionsOrWithAWallForItsFirstPanel()
+        TakeOff()
+        ' The stand-in's curtain grid of wall 304, changed for this test only.
+        Dim grid = F.UI(Function() CType(F.UIApp.ActiveUIDocument.Document.GetElement(New ElementId(304)), Wall).CurtainGrid)
+        Dim ids = Function(name As String) CType(grid.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(grid), List(Of ElementId))
+        Dim mullions = ids("mullionIds").ToList()
+        Try
+            ids("mullionIds").Clear()
+            Assert.Equal({"Curtain Panels/Glass"}, Find(304))
+            ids("mullionIds").AddRange(mullions)
+            ids("panelIds").Insert(0, New ElementId(303))
+            Assert.Equal({"Curtain Wall Mullions/Aluminium"}, Find(304))
+        Finally
+            ids("panelIds").RemoveAll(Function(i) i.IntegerValue = 303)
+            If ids("mullionIds").Count = 0 Then ids("mullionIds").AddRange(mullions)
+        End Try
     End Sub
 
     <Fact>
@@ -237,6 +306,16 @@ Public Class MaterialsTests
         Assert.False(view.IsElementVisibleInTemporaryViewMode(TemporaryViewMode.TemporaryHideIsolate, New ElementId(301)))
         F.UI(Sub() F.Pane.tsbIsolateMaterials.PerformClick())
         Assert.False(F.UI(Function() view.IsInTemporaryViewMode(TemporaryViewMode.TemporaryHideIsolate)))
+        ' Called inside a transaction its caller holds, isolating works in that transaction.
+        F.UI(Sub()
+                 Using t As New Transaction(F.UIApp.ActiveUIDocument.Document, "Caller")
+                     t.Start()
+                     Assert.True(HighlightElements("Materials", F.UIApp.ActiveUIDocument, floor.Elements))
+                     t.Commit()
+                 End Using
+             End Sub)
+        Assert.True(F.UI(Function() view.IsInTemporaryViewMode(TemporaryViewMode.TemporaryHideIsolate)))
+        F.UI(Sub() ResetHighlight(F.UIApp.ActiveUIDocument))
     End Sub
 
     <Fact>

@@ -145,6 +145,14 @@ Public Class SettingsTests
         Next
         Saved.Reload()
         Assert.Equal({"Comments", "Volume"}, Saved.revitfields.Cast(Of String).ToArray())
+        ' A press below the last parameter of either list starts no drag.
+        For Each list In {lbRevit, F.Pane.lbRevit2}
+            F.UI(Sub()
+                     Assert.NotEmpty(list.Items)
+                     Dim below = list.GetItemRectangle(list.Items.Count - 1).Bottom + 1
+                     Raise(list, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, below, 0))
+                 End Sub)
+        Next
         F.UI(Sub()
                  lbAdd.SelectedIndex = lbAdd.Items.IndexOf("Volume")
                  Raise(lbAdd, "OnDoubleClick", EventArgs.Empty)
@@ -235,6 +243,15 @@ Public Class SettingsTests
         ClickCell(grid, walls, "Unit")
         PickCombo(grid, "Area")
         Assert.All(walls.Families, Sub(f) Assert.Equal("Area", f.Unit))
+        ' A unit set in code repaints the bound grid.
+        Dim repaints = 0
+        Dim counter As InvalidateEventHandler = Sub(s, e) repaints += 1
+        F.UI(Sub()
+                 AddHandler grid.TableControl.Invalidated, counter
+                 walls.Unit = "Volume"
+                 RemoveHandler grid.TableControl.Invalidated, counter
+             End Sub)
+        Assert.NotEqual(0, repaints)
 
         ' A family of an excluded category can't be included; once the category is, it can.
         F.UI(Sub() grid.ExpandDetailsViewAt(categories.Categories.IndexOf(walls)))
@@ -246,6 +263,15 @@ Public Class SettingsTests
         ClickCell(child(), family, "Included")
         Assert.False(family.Included)
         Assert.True(walls.Families(1).Included)
+        ' So does a family's unit, in the family rows.
+        repaints = 0
+        Dim rows = child()
+        F.UI(Sub()
+                 AddHandler rows.TableControl.Invalidated, counter
+                 family.Unit = "Volume"
+                 RemoveHandler rows.TableControl.Invalidated, counter
+             End Sub)
+        Assert.NotEqual(0, repaints)
     End Sub
 
     <Fact>
