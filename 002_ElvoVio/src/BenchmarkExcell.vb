@@ -39,12 +39,12 @@ Class BenchmarkExcell
                 For rowNo = 1 To sheet.LastRowNum + 1 - 1
                     Dim row = sheet.GetRow(rowNo)
 
-                    ' Column ids are positions in the header's Cells list, and row.Cells holds
-                    ' only the cells that exist, so the columns line up only in rows that start at
-                    ' column 0 with no gaps. Rows with an empty id are skipped. An out-of-range
-                    ' position throws, which ends the loop but keeps rows already added.
-                    If row IsNot Nothing AndAlso GetResult(row.Cells(BenchIds.BenchmarkId)).ToString() <> String.Empty AndAlso row.FirstCellNum <= 0 Then
-                        Benchmarks.Add(GetFilledBenchmark(row))
+                    ' Column ids are positions in the header's Cells list, and each row's cells are
+                    ' read by that column, so an empty cell reads as empty text. Rows with an empty
+                    ' id are skipped, and so is a row that GetFilledBenchmark could not read.
+                    If row IsNot Nothing AndAlso GetResult(row.GetCell(BenchIds.BenchmarkId)).ToString() <> String.Empty AndAlso row.FirstCellNum <= 0 Then
+                        Dim bm = GetFilledBenchmark(row)
+                        If bm IsNot Nothing Then Benchmarks.Add(bm)
                     End If
                 Next
 
@@ -67,24 +67,24 @@ Class BenchmarkExcell
             ' Numeric cells come back as Double and are turned into text with the current culture.
             ' 42 becomes "42", and 350.7 becomes "350.7" or "350,7".
             Dim bm = New Benchmark With {
-                .BenchmarkID = GetResult(row.Cells(BenchIds.BenchmarkId)).ToString(),
-                .Areas = GetResult(row.Cells(BenchIds.Areas)).ToString(),
-                .BuildingTypes = GetResult(row.Cells(BenchIds.BuildingTypes)).ToString(),
-                .IndicatorIDs = GetResult(row.Cells(BenchIds.IndicatorIds)).ToString(),
-                .AppliedDenominator = GetResult(row.Cells(BenchIds.AppliedDenominator)).ToString(),
-                .BenchmarkName = GetResult(row.Cells(BenchIds.BenchmarkName)).ToString(),
-                .BenchmarkDate = GetDate(row.Cells(BenchIds.BenchmarkDate)),
-                .BenchmarkType = GetResult(row.Cells(BenchIds.BenchmarkType)).ToString(),
-                .IndexMin = GetResult(row.Cells(BenchIds.IndexMin)).ToString(),
+                .BenchmarkID = GetResult(row.GetCell(BenchIds.BenchmarkId)).ToString(),
+                .Areas = GetResult(row.GetCell(BenchIds.Areas)).ToString(),
+                .BuildingTypes = GetResult(row.GetCell(BenchIds.BuildingTypes)).ToString(),
+                .IndicatorIDs = GetResult(row.GetCell(BenchIds.IndicatorIds)).ToString(),
+                .AppliedDenominator = GetResult(row.GetCell(BenchIds.AppliedDenominator)).ToString(),
+                .BenchmarkName = GetResult(row.GetCell(BenchIds.BenchmarkName)).ToString(),
+                .BenchmarkDate = GetDate(row.GetCell(BenchIds.BenchmarkDate)),
+                .BenchmarkType = GetResult(row.GetCell(BenchIds.BenchmarkType)).ToString(),
+                .IndexMin = GetResult(row.GetCell(BenchIds.IndexMin)).ToString(),
                 .Index = New Dictionary(Of String, String) From {
-                    {"A", Fix(GetResult(row.Cells(BenchIds.IndexA)).ToString())},
-                    {"B", Fix(GetResult(row.Cells(BenchIds.IndexB)).ToString())},
-                    {"C", Fix(GetResult(row.Cells(BenchIds.IndexC)).ToString())},
-                    {"D", Fix(GetResult(row.Cells(BenchIds.IndexD)).ToString())},
-                    {"E", Fix(GetResult(row.Cells(BenchIds.IndexE)).ToString())},
-                    {"F", Fix(GetResult(row.Cells(BenchIds.IndexF)).ToString())},
-                    {"G", Fix(GetResult(row.Cells(BenchIds.IndexG)).ToString())}},
-                .BenchmarkSourceInformation = GetResult(row.Cells(BenchIds.BenchmarkSourceInformation)).ToString()
+                    {"A", Fix(GetResult(row.GetCell(BenchIds.IndexA)).ToString())},
+                    {"B", Fix(GetResult(row.GetCell(BenchIds.IndexB)).ToString())},
+                    {"C", Fix(GetResult(row.GetCell(BenchIds.IndexC)).ToString())},
+                    {"D", Fix(GetResult(row.GetCell(BenchIds.IndexD)).ToString())},
+                    {"E", Fix(GetResult(row.GetCell(BenchIds.IndexE)).ToString())},
+                    {"F", Fix(GetResult(row.GetCell(BenchIds.IndexF)).ToString())},
+                    {"G", Fix(GetResult(row.GetCell(BenchIds.IndexG)).ToString())}},
+                .BenchmarkSourceInformation = GetResult(row.GetCell(BenchIds.BenchmarkSourceInformation)).ToString()
 }
             Return bm
         Catch ex As Exception
@@ -142,14 +142,17 @@ Class BenchmarkExcell
     End Sub
 
     Private Function GetDate(ByVal cell As ICell) As DateTime
+        ' A spreadsheet date is a numeric cell holding the date's serial number; text reads as yyyy-MM-dd.
+        If cell IsNot Nothing AndAlso cell.CellType = CellType.Numeric Then Return cell.DateCellValue.Value
         Return DateTime.ParseExact(GetResult(cell).ToString(), "yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>
-    ''' Formula cells return empty text, so their cached results are never read. A Nothing cell
-    ''' throws.
+    ''' Formula cells return empty text, so their cached results are never read. A Nothing cell,
+    ''' one missing from its row, is empty text too.
     ''' </summary>
     Public Shared Function GetResult(ByVal cell As ICell) As Object
+        If cell Is Nothing Then Return String.Empty
         Select Case cell.CellType
             Case CellType.Unknown
                 Return String.Empty

@@ -35,7 +35,7 @@ Friend Class BenchmarkManager
 
     Private Function CalculateValueToCompare() As Double
         ' Example: a total of 250,000 over a gross area of 2,000 gives 125,000. A zero area gives
-        ' infinity, which CalculateGrade turns into NA.
+        ' infinity, or NaN with a zero total too, which CalculateGrade turns into NA.
         Return GetGlobalWarmingPotential() / GetGrossArea() * 1000
     End Function
 
@@ -57,9 +57,9 @@ Friend Class BenchmarkManager
         ' current culture, lands in the Catch: the user sees the message and the grade is NA.
         Try
             If benchmarkToCompare Is Nothing Then Return BenchResult.NC
-            ' Zero, negative and infinite values cannot be graded, so NA is returned before any
+            ' Zero, negative, infinite and NaN values cannot be graded, so NA is returned before any
             ' threshold is read.
-            If valueToCompare <= 0 OrElse Double.IsInfinity(valueToCompare) Then Return BenchResult.NA
+            If valueToCompare <= 0 OrElse Double.IsInfinity(valueToCompare) OrElse Double.IsNaN(valueToCompare) Then Return BenchResult.NA
             If String.Equals(benchmarkToCompare.BenchmarkType, "passfail", StringComparison.CurrentCultureIgnoreCase) Then
                 Return If(valueToCompare < Double.Parse(benchmarkToCompare.PassLevel), BenchResult.PASS, BenchResult.FAIL)
             End If
@@ -195,8 +195,8 @@ Friend Class BenchmarkManager
         Dim country As String = selectedCountry
         Dim bt As String = selectedBuildingType
 
-        If String.IsNullOrEmpty(country) AndAlso String.IsNullOrEmpty(bt) Then Return False
-        If String.IsNullOrEmpty(benchmark.Areas) AndAlso String.IsNullOrEmpty(benchmark.BuildingTypes) Then Return False
+        If String.IsNullOrEmpty(country) OrElse String.IsNullOrEmpty(bt) Then Return False
+        If String.IsNullOrEmpty(benchmark.Areas) OrElse String.IsNullOrEmpty(benchmark.BuildingTypes) Then Return False
 
         ' Both the country and the building type must appear as case-insensitive substrings.
         If benchmark.Areas.ToUpper.Contains(country.ToUpper) AndAlso

@@ -84,6 +84,10 @@ Public Class Mappings
                 If info_resource.ResourceItem.ToLower().Contains(splitted(0).ToLower()) AndAlso info_resource.ResourceItem.ToLower().Contains(splitted(1).ToLower()) AndAlso info_resource.ResourceItem.ToLower().Contains(splitted(2).ToLower()) AndAlso info_resource.ResourceItem.ToLower().Contains(splitted(3).ToLower()) AndAlso info_resource.ResourceItem.ToLower().Contains(splitted(4).ToLower()) Then
                     Return True
                 End If
+            Case Else
+                If splitted.All(Function(word) info_resource.ResourceItem.ToLower().Contains(word.ToLower())) Then
+                    Return True
+                End If
         End Select
         Return False
     End Function

@@ -10,9 +10,8 @@ Module ModRevitParameters
         Dim fields() As String
         fields = Nothing
         Try
-            ' ReDim takes the upper bound, so the array has one slot more than both lists
-            ' together, and that last entry stays Nothing.
-            ReDim Preserve fields(revitParameters.Count + revitParameters2.Count)
+            ' ReDim takes the upper bound, so the array holds one slot for each name of both lists.
+            ReDim Preserve fields(revitParameters.Count + revitParameters2.Count - 1)
 
             For Each p As String In revitParameters
                 fields(counter) = p

@@ -180,7 +180,7 @@ Public Class ResultInfo
         End Get
         Set(value As Boolean)
             _composite = value
-            RaisePropertyChanged("MappedMaterial")
+            RaisePropertyChanged("Composite")
         End Set
     End Property
 

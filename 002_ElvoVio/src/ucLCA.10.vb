@@ -37,6 +37,7 @@ Partial Public Class ucLCA
 
             SfDataGrid5.AutoGenerateColumns = False
             SfDataGrid5.Columns.Clear()
+            SfDataGrid5.SortColumnDescriptions.Clear()
             SfDataGrid5.Columns.Add(New GridTextColumn With {
             .MappingName = "Id", .HeaderText = "Id",
             .MinimumWidth = 100, .AllowEditing = False

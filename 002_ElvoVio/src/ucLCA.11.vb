@@ -122,10 +122,9 @@ Partial Public Class ucLCA
                     mi.Comment = m.Comment
                     mi.UnitCost = m.UnitCost
 
-                    ' A parameter key found in both Parameters and Parameters2 with different
-                    ' values makes ToDictionary throw. The Catch below then shows the message and
-                    ' no web calculation is started.
-                    mi.ExtraInfo = (From p In m.Parameters.Union(m.Parameters2) Select p).ToDictionary(Function(p) p.Key, Function(p) p.Value)
+                    ' A parameter key found in both Parameters and Parameters2 is sent once, with
+                    ' the Parameters2 value, as the grid shows it.
+                    mi.ExtraInfo = (From p In m.Parameters.Union(m.Parameters2) Group By p.Key Into g = Group).ToDictionary(Function(p) p.Key, Function(p) p.g.Last().Value)
 
                     mi.MaterialGroup = m.StructuralMaterial
                     mi.UserClassification = m.UserClassification
@@ -184,7 +183,7 @@ Partial Public Class ucLCA
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "UpdateMaterials")
         End Try
     End Sub
     Public Sub updateBenchmarks()
@@ -193,7 +192,7 @@ Partial Public Class ucLCA
             i.UpdateBenchmarks(benchmarksPath, securityToken)
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "UpdateBenchmarks")
         End Try
 
     End Sub
@@ -203,7 +202,7 @@ Partial Public Class ucLCA
             i.UpdateBenchmarks2(benchmarksPath, securityToken)
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "UpdateBenchmarks")
         End Try
     End Sub
     Public Sub updateResources()
@@ -224,7 +223,8 @@ Partial Public Class ucLCA
                                          e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Dim i As New Seltator.Interface
 
-        tsbDatabase.Enabled = False
+        ' The button belongs to the UI thread, so it is disabled there.
+        Invoke(Sub() tsbDatabase.Enabled = False)
         retResources = i.UpdateResourceLibrary(materialsPath, tempPath, securityToken)
 
     End Sub
@@ -233,9 +233,11 @@ Partial Public Class ucLCA
     e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
 
         tsbDatabase.Enabled = True
-        ' Only a return value of 2 opens DiaResources; any other value just enables the button
-        ' again.
-        If retResources = 2 Then
+        ' A failed update is shown. Otherwise only a return value of 2 opens DiaResources; any
+        ' other value just enables the button again.
+        If e.Error IsNot Nothing Then
+            MessageBox.Show(e.Error.Message, "UpdateResources")
+        ElseIf retResources = 2 Then
             Dim diaResources As New DiaResources
             diaResources.ShowDialog()
         End If

@@ -213,7 +213,7 @@ Partial Public Class ucLCA
     End Sub
 
     ''' <summary>
-    ''' Save runs before WriteIniSettings. If Save throws, the ini file is not written and no error
+    ''' Save runs before WriteIniSettings. If Save throws, the ini file is not written and the error
     ''' is shown.
     ''' </summary>
     Public Sub SaveSettings()
@@ -245,6 +245,7 @@ Partial Public Class ucLCA
             My.Settings.Save()
             WriteIniSettings()
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "SaveSettings")
         End Try
     End Sub
 

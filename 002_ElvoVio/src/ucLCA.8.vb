@@ -12,8 +12,10 @@ Partial Public Class ucLCA
         Try
 
             ' PopulateResults can run more than once. Without clearing, each call would add a
-            ' second full set of columns.
+            ' second full set of columns, sorts and groups.
             Me.SfDataGrid3.Columns.Clear()
+            Me.SfDataGrid3.SortColumnDescriptions.Clear()
+            Me.SfDataGrid3.GroupColumnDescriptions.Clear()
 
             Me.SfDataGrid3.AutoGenerateColumns = False
             Me.SfDataGrid3.Columns.Add(New GridTextColumn() With {.MappingName = "Id", .HeaderText = "Id"})
@@ -73,7 +75,7 @@ Partial Public Class ucLCA
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "PopulateResults")
         End Try
     End Sub
     Public Function ignore2dResults(ByVal o As Object) As Boolean
@@ -89,11 +91,11 @@ Partial Public Class ucLCA
     Private Sub SfDataGrid3_SelectionChanged(ByVal sender As Object, ByVal e As Syncfusion.WinForms.DataGrid.Events.SelectionChangedEventArgs) Handles SfDataGrid3.SelectionChanged
         Dim dataGrid As SfDataGrid = CType(CType(e, GridEventArgs).OriginalSender, SfDataGrid)
         Dim selecteditems As ObservableCollection(Of Object) = dataGrid.SelectedItems
-        ' lcaId comes from the current item alone, even when several rows are selected. The
-        ' profile buttons use it.
+        ' lcaId comes from the current item alone, even when several rows are selected, and is
+        ' blank with no selection. The profile buttons use it.
         Dim record As ResultInfo = dataGrid.SelectedItem
         Try
-            lcaId = record.ResourceId
+            lcaId = If(record?.ResourceId, "")
             selectedElements = New System.Collections.Generic.List(Of Autodesk.Revit.DB.Element)
             ' A material matches a selected row only when both Name and Class are equal. The same
             ' name under another class is a separate row, so Class must stay in the data even

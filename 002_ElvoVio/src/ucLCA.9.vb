@@ -93,12 +93,12 @@ Partial Public Class ucLCA
                         Case 5
                             series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(51, 168, 0))
                     End Select
-                    Graphics.Series.Add(series1)
                     i = i + 1
                     count1 = count1 + 1
 
                 End If
             Next
+            Graphics.Series.Add(series1)
             ' Sorting by Y descending keeps the bars in rank order.
             series1.SortBy = Syncfusion.Windows.Forms.Chart.ChartSeriesSortingType.Y
             series1.SortOrder = Syncfusion.Windows.Forms.Chart.ChartSeriesSortingOrder.Descending
@@ -179,10 +179,10 @@ Partial Public Class ucLCA
                         Case 5
                             series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(51, 168, 0))
                     End Select
-                    Graphics.Series.Add(series1)
                     i = i + 1
                 End If
             Next
+            Graphics.Series.Add(series1)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "PopulateChart")
         End Try
@@ -195,7 +195,7 @@ Partial Public Class ucLCA
         LoginInfo = New Login
 
         LoginInfo.UserName = My.Settings.username
-        LoginInfo.Password = My.Settings.password
+        LoginInfo.Password = StoredPassword()
 
         PropertyGridLogin.SelectedObject = LoginInfo
         ' The button stays disabled only when both stored values are blank; one non-blank field is
@@ -219,12 +219,24 @@ Partial Public Class ucLCA
 
         username = LoginInfo.UserName
         password = LoginInfo.Password
-        'Save settings
+        'Save settings; the password is stored encrypted for the current user
         My.Settings.username = username
-        My.Settings.password = password
+        My.Settings.password = Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(Encoding.UTF8.GetBytes(password), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
         ' Every edit is saved straight away, so tsbLogin_Click always sees the latest values.
         My.Settings.Save()
     End Sub
+
+    ''' <summary>
+    ''' Decrypts the stored password. An empty setting, or one that is not an encrypted value of
+    ''' this user, gives "".
+    ''' </summary>
+    Private Shared Function StoredPassword() As String
+        Try
+            Return Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(My.Settings.password), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+        Catch ex As Exception
+            Return ""
+        End Try
+    End Function
 
     Private Sub tsbLogin_Click(sender As Object, e As EventArgs) Handles tsbLogin.Click
         Dim interface1 As New Seltator.Interface
@@ -233,7 +245,7 @@ Partial Public Class ucLCA
             ' Credentials come from My.Settings, not from LoginInfo. An edit only reaches this
             ' call because PropertyValueChanged saves it first.
             username = My.Settings.username
-            password = My.Settings.password
+            password = StoredPassword()
 
             ' The button caption doubles as the session state: "Login" means logged out, and any
             ' other caption means logged in.

@@ -62,6 +62,12 @@ Public Class ResultsTests
     Public Sub LoginAcceptsTheRightPasswordRefusesAWrongOneAndLogsOut()
         LogIn()
         Assert.Equal(PaneFixture.UserName, F.UI(Function() F.Pane.tslLogged.Text))
+        ' The saved password is not the plain text, and the pane's next load reads it back.
+        Dim saved = ElvoVio.My.MySettings.Default
+        saved.Reload()
+        Assert.NotEqual(PaneFixture.Password, saved.password)
+        F.UI(Sub() F.Pane.PopulateLogin())
+        Assert.Equal(PaneFixture.Password, F.UI(Function() LoginInfo.Password))
         Assert.False(String.IsNullOrEmpty(Seltator.Properties.Settings.Default.key))
         F.UI(Sub() F.Pane.tsbLogin.PerformClick())
         Assert.Equal("Login", F.UI(Function() F.Pane.tsbLogin.Text))
@@ -126,6 +132,10 @@ Public Class ResultsTests
         Finally
             Seltator.Properties.Settings.Default.ServiceUrl = url
         End Try
+        ' Set up again, as on the pane's next load, the grid keeps one sort and one grouping.
+        F.UI(Sub() F.Pane.PopulateResults())
+        Assert.Equal({"ResultAbsolute"}, F.UI(Function() F.Pane.SfDataGrid3.SortColumnDescriptions.Select(Function(d) d.ColumnName).ToArray()))
+        Assert.Equal({"Category"}, F.UI(Function() F.Pane.SfDataGrid3.GroupColumnDescriptions.Select(Function(d) d.ColumnName).ToArray()))
     End Sub
 
     <Fact>
@@ -157,6 +167,8 @@ Public Class ResultsTests
     <Fact>
     Public Sub ImpactAndIntensityColourTheViewByQuintileAndUntickingClears()
         Dim rows = RoundTrip()
+        ' A result whose material is no longer in the take-off colours nothing; the others still do.
+        F.UI(Sub() results.Results.Insert(0, New ResultInfo(1, "Removed material", rows(0).Category, rows(0).Family, rows(0).Type, rows(0).Class, 1.0, 1.0, 100, 1, 1, "", "1", "x", False, "", " ", 0)))
         For Each pass In {New With {.Button = F.Pane.tsbImpact, .Q = CType(Function(r As ResultInfo) r.AbsoluteShareQuintile, Func(Of ResultInfo, Double))},
                           New With {.Button = F.Pane.tsbIntensity, .Q = CType(Function(r As ResultInfo) r.IntensityQuintile, Func(Of ResultInfo, Double))}}
             F.UI(Sub() pass.Button.PerformClick())
@@ -193,7 +205,7 @@ Public Class ResultsTests
     Public Sub GraphicsChartsTheResultsRankedByTons()
         Dim rows = RoundTrip()
         ' The chart stand-in keeps its series, points and colours internal, as the control draws them.
-        Dim series = F.UI(Function() CType(Internal(F.Pane.Graphics.Series, "Items"), List(Of Syncfusion.Windows.Forms.Chart.ChartSeries)).Distinct().ToList())
+        Dim series = F.UI(Function() CType(Internal(F.Pane.Graphics.Series, "Items"), List(Of Syncfusion.Windows.Forms.Chart.ChartSeries)).ToList())
         Assert.Single(series)
         Dim points = CType(Internal(series(0).Points, "Items"), List(Of KeyValuePair(Of String, Double)))
         Dim ranked = rows.Where(Function(r) r.ResultAbsolute > 0).OrderByDescending(Function(r) r.ResultAbsolute).ToList()
@@ -201,6 +213,11 @@ Public Class ResultsTests
         Assert.Equal("1." & ranked(0).Material, points(0).Key)
         Dim top = CType(Internal(series(0).Styles(0).Interior, "BackColor"), System.Drawing.Color)
         Assert.Equal(Palette(CInt(ranked(0).AbsoluteShareQuintile)), (top.R, top.G, top.B))
+        ' The chart of ranks alone holds one series too.
+        F.UI(Sub() F.Pane.PopulateChart2())
+        Dim ranks = Assert.Single(F.UI(Function() CType(Internal(F.Pane.Graphics.Series, "Items"), List(Of Syncfusion.Windows.Forms.Chart.ChartSeries)).ToList()))
+        Assert.Equal({"01", "02"}, CType(Internal(ranks.Points, "Items"), List(Of KeyValuePair(Of String, Double))).Take(2).Select(Function(p) p.Key))
+        F.UI(Sub() F.Pane.PopulateChart())
     End Sub
 
     Private Shared Function Internal(target As Object, name As String) As Object
@@ -237,10 +254,15 @@ Public Class ResultsTests
     Public Sub LcaInCloudUploadsToTheWebFromTheToolbarAndAsTheRibbonCommand()
         LogIn()
         F.UI(Sub() F.Pane.TabControl.SelectedTab = F.Pane.TabMaterials)
+        ' A row whose element has a parameter named as one of its material's, with another value.
+        Dim row = F.UI(Function() materials.Materials.First(Function(m) m.Parameters2.Count > 0))
+        Dim key = row.Parameters2.Keys.First()
+        F.UI(Sub() row.Parameters(key) = "not " & row.Parameters2(key))
         Dim pages = Record(Sub()
                                F.UI(Sub() F.Pane.tsbCloud.PerformClick())
                                F.UI(Sub() RevitHost.Host.Run(F.UIApp, "ElvoVio.ShowCloud"))
                            End Sub)
+        F.UI(Sub() row.Parameters.Remove(key))
         Assert.Equal(2, pages.Count)
         Dim name = F.UI(Function() materials.Materials.First().Name)
         Using wc As New WebClient()
@@ -249,6 +271,46 @@ Public Class ResultsTests
             Next
         End Using
         Assert.Empty(F.TakeDialogs())
+    End Sub
+
+    <Fact>
+    Public Sub BenchmarkWorkbookRowsAreReadByColumnWithSpreadsheetDates()
+        Dim heads = {"benchmarkId", "areas", "buildingTypes", "indicatorIds", "appliedDenominator", "benchmarkName", "benchmarkDate", "benchmarkType", "indexMin",
+                     "indexA", "indexB", "indexC", "indexD", "indexE", "indexF", "indexG", "benchmarkSourceInformation"}
+        Dim file = Path.Combine(F.Root, "benchmarks.xlsx")
+        Using book As New NPOI.XSSF.UserModel.XSSFWorkbook(), stream = IO.File.Create(file)
+            Dim sheet = book.CreateSheet()
+            ' Nothing leaves the cell out of the row, as a spreadsheet does with an empty cell.
+            Dim put = Sub(r As Integer, values As Object())
+                          Dim row = sheet.CreateRow(r)
+                          For c = 0 To values.Length - 1
+                              If TypeOf values(c) Is Date Then row.CreateCell(c).SetCellValue(CDate(values(c)))
+                              If TypeOf values(c) Is String Then row.CreateCell(c).SetCellValue(CStr(values(c)))
+                          Next
+                      End Sub
+            put(0, heads)
+            put(1, {"b1", "FI", "office", Nothing, "GFA", "Spreadsheet date", #2021-03-01#, "rating", "0", "100", "200", "300", "400", "500", "600", "700", "CH"})
+            put(2, {"b2", "FI", "office", "GWP", "GFA", "Unreadable date", "next spring", "rating", "0", "100", "200", "300", "400", "500", "600", "700", "CH"})
+            put(3, {"b3", "SE", "office", "GWP", "GFA", "Text date", "2020-01-01", "rating", "0", "110", "210", "310", "410", "510", "610", "710", "CH"})
+            book.Write(stream)
+        End Using
+        Dim shipped = F.UI(Function() benchmarksPath)
+        Try
+            F.UI(Sub()
+                     benchmarksPath = file
+                     Call New BenchmarkExcell().CollectBenchmarksFromExcel()
+                 End Sub)
+            ' The unreadable row is left out; the empty cell leaves the columns after it in place.
+            Dim read = F.UI(Function() Benchmarks.ToList())
+            Assert.Equal({"Spreadsheet date", "Text date"}, F.UI(Function() colBenchmarks.Cast(Of String).ToArray()))
+            Assert.Equal({#2021-03-01#, #2020-01-01#}, read.Select(Function(b) b.BenchmarkDate))
+            Assert.Equal({"|GFA|100|CH", "GWP|GFA|110|CH"}, read.Select(Function(b) String.Join("|", b.IndicatorIDs, b.AppliedDenominator, b.Index("A"), b.BenchmarkSourceInformation)))
+        Finally
+            F.UI(Sub()
+                     benchmarksPath = shipped
+                     Call New BenchmarkExcell().CollectBenchmarksFromExcel()
+                 End Sub)
+        End Try
     End Sub
 
     <Fact>
@@ -274,9 +336,17 @@ Public Class ResultsTests
                                   selectedBenchmark = Nothing
                                   selectedCountry = "US" : total = 150
                                   out.Add(New BenchmarkManager().CalculateBenchmark(list.Take(1), False))
+                                  ' No total and no area: nothing to grade.
+                                  selectedBenchmark = Nothing
+                                  total = 0 : grossArea = 0
+                                  out.Add(New BenchmarkManager().CalculateBenchmark(list, False))
+                                  ' No country, a building type, and a benchmark without areas: graded by type.
+                                  selectedBenchmark = Nothing
+                                  selectedCountry = Nothing : total = 150 : grossArea = 1000
+                                  out.Add(New BenchmarkManager().CalculateBenchmark(list.Concat({bench("no areas", Nothing, "office", #2018-01-01#)}), False))
                                   Return out
                               End Function)
-            Assert.Equal({"A", "B", "B", "C", "D", "F", "G", "G", "NA", "both, newer", "NC"}, grades)
+            Assert.Equal({"A", "B", "B", "C", "D", "F", "G", "G", "NA", "both, newer", "NC", "NA", "B"}, grades)
         Finally
             F.UI(Sub()
                      grossArea = saved.Item1 : total = saved.Item2 : selectedCountry = saved.Item3 : selectedBuildingType = saved.Item4
