@@ -505,7 +505,8 @@ namespace Seltator
             try
             {
                 // The handler resolves an assembly by simple name to one that is already loaded,
-                // ignoring version and key.
+                // ignoring version and key. It is added once for the whole application domain.
+                AppDomain.CurrentDomain.AssemblyResolve -= new ResolveEventHandler(CurrentDomain_AssemblyResolve);
                 AppDomain.CurrentDomain.AssemblyResolve += new ResolveEventHandler(CurrentDomain_AssemblyResolve);
 
                 var pathdir = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
@@ -523,6 +524,7 @@ namespace Seltator
         {
             try
             {
+                AppDomain.CurrentDomain.AssemblyResolve -= new ResolveEventHandler(CurrentDomain_AssemblyResolve);
                 AppDomain.CurrentDomain.AssemblyResolve += new ResolveEventHandler(CurrentDomain_AssemblyResolve);
 
                 var pathdir = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
@@ -763,7 +765,7 @@ namespace Seltator
         /// Compares only the part of the name before the first comma. It returns null when nothing
         /// matches, which lets normal resolution fail as usual.
         /// </summary>
-        private Assembly CurrentDomain_AssemblyResolve(object sender, ResolveEventArgs args)
+        private static Assembly CurrentDomain_AssemblyResolve(object sender, ResolveEventArgs args)
         {
             Assembly tryAssembly = null;
             var assemblyname = args.Name.Split(',')[0];
