@@ -226,6 +226,18 @@ Public Class SettingsTests
              End Sub)
     End Sub
 
+    ''' <summary>How often the grid's table repaints while the action runs on the UI thread.</summary>
+    Private Function Repaints(grid As SfDataGrid, action As Action) As Integer
+        Dim count = 0
+        Dim counter As InvalidateEventHandler = Sub(s, e) count += 1
+        F.UI(Sub()
+                 AddHandler grid.TableControl.Invalidated, counter
+                 action()
+                 RemoveHandler grid.TableControl.Invalidated, counter
+             End Sub)
+        Return count
+    End Function
+
     <Fact>
     Public Sub J16_RefreshCollectsCategoriesAndEditsReachTheirFamilies()
         ResetOptions()
@@ -244,14 +256,7 @@ Public Class SettingsTests
         PickCombo(grid, "Area")
         Assert.All(walls.Families, Sub(f) Assert.Equal("Area", f.Unit))
         ' A unit set in code repaints the bound grid.
-        Dim repaints = 0
-        Dim counter As InvalidateEventHandler = Sub(s, e) repaints += 1
-        F.UI(Sub()
-                 AddHandler grid.TableControl.Invalidated, counter
-                 walls.Unit = "Volume"
-                 RemoveHandler grid.TableControl.Invalidated, counter
-             End Sub)
-        Assert.NotEqual(0, repaints)
+        Assert.NotEqual(0, Repaints(grid, Sub() walls.Unit = "Volume"))
 
         ' A family of an excluded category can't be included; once the category is, it can.
         F.UI(Sub() grid.ExpandDetailsViewAt(categories.Categories.IndexOf(walls)))
@@ -264,14 +269,7 @@ Public Class SettingsTests
         Assert.False(family.Included)
         Assert.True(walls.Families(1).Included)
         ' So does a family's unit, in the family rows.
-        repaints = 0
-        Dim rows = child()
-        F.UI(Sub()
-                 AddHandler rows.TableControl.Invalidated, counter
-                 family.Unit = "Volume"
-                 RemoveHandler rows.TableControl.Invalidated, counter
-             End Sub)
-        Assert.NotEqual(0, repaints)
+        Assert.NotEqual(0, Repaints(child(), Sub() family.Unit = "Volume"))
     End Sub
 
     <Fact>
