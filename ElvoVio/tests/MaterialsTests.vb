@@ -140,7 +140,7 @@ Public Class MaterialsTests
     Public Sub TakeOffKeepsSystemWallsBesideAFamilyWhatFollowsAnExcludedNameAndLinkedTypes()
         ' A model of its own and its link (tests/model/edge.json), the active document for this test.
         Dim edge As New UIApplication(New Autodesk.Revit.ApplicationServices.Application())
-        edge.OpenAndActivateDocument(Path.Combine(F.RepoRoot, "002_ElvoVio", "tests", "model", "edge.json"))
+        edge.OpenAndActivateDocument(Path.Combine(F.RepoRoot, "ElvoVio", "tests", "model", "edge.json"))
         Dim link = edge.Application.Documents.Cast(Of Document).Single(Function(d) d.IsLinked)
         Try
             F.UI(Sub() UIApplication.Current = edge)
