@@ -270,6 +270,7 @@ Public Class SettingsTests
         Assert.True(walls.Families(1).Included)
         ' So does a family's unit, in the family rows.
         Assert.NotEqual(0, Repaints(child(), Sub() family.Unit = "Volume"))
+        ResetOptions()
     End Sub
 
     <Fact>
