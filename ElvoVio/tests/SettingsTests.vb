@@ -112,7 +112,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J12_OptionsAreSavedAndScopeOrCompositeRecollectCategories()
+    Public Sub OptionsAreSavedAndScopeOrCompositeRecollectCategories()
         ResetOptions()
         SetOption("ShowTypes", False)
         SetOption("Scope", Settings.TestEnum.Building Or Settings.TestEnum.Plumbing)
@@ -132,7 +132,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J13_DroppedParametersAreSavedAndBecomeMaterialsColumns()
+    Public Sub DroppedParametersAreSavedAndBecomeMaterialsColumns()
         ShowTab(F.Pane.TabSettings, F.Pane.TabRevit)
         Dim lbRevit = F.Pane.lbRevit, lbAdd = F.Pane.lbAdditional
         Assert.Contains("Comments", F.UI(Function() lbRevit.Items.Cast(Of String).ToList()))
@@ -169,7 +169,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J14_J6_GroupingEditsAreWrittenToSettingsIniAtShutdown()
+    Public Sub GroupingEditsAreWrittenToSettingsIniAtShutdown()
         Dim ini = Path.Combine(Path.GetDirectoryName(GetType(ucLCA).Assembly.Location), "settings.ini")
         Dim shipped = File.ReadAllText(ini)
         Try
@@ -197,7 +197,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J9_J15_LinksAndPhasesInTheModelTreeLimitTheTakeOff()
+    Public Sub LinksAndPhasesInTheModelTreeLimitTheTakeOff()
         ResetOptions()
         ShowTab(F.Pane.TabModel)
         Dim tree = F.Pane.TreeView1
@@ -239,7 +239,7 @@ Public Class SettingsTests
     End Function
 
     <Fact>
-    Public Sub J16_RefreshCollectsCategoriesAndEditsReachTheirFamilies()
+    Public Sub RefreshCollectsCategoriesAndEditsReachTheirFamilies()
         ResetOptions()
         ShowTab(F.Pane.TabCategories)
         F.UI(Sub() F.Pane.tsbCategories.PerformClick())
@@ -274,7 +274,7 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
-    Public Sub J3_J7_CommandsShowAndHideThePane()
+    Public Sub CommandsShowAndHideThePane()
         Dim pane = F.UI(Function() F.UIApp.GetDockablePane(dpid))
         F.UI(Sub() RevitHost.Host.Run(F.UIApp, "ElvoVio.HideDockableWindows"))
         Assert.False(pane.IsShown() OrElse PluginVisible)

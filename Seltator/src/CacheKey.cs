@@ -1,4 +1,4 @@
-// Replacement for the library's missing cache key (six fields, value equality), written for this project.
+// Key of the result cache: six fields, value equality.
 using System;
 
 namespace Seltator

@@ -1,4 +1,4 @@
-// Replacement for the library's missing result row type (one row of the result workbook), written for this project.
+// One row of the result workbook.
 namespace Seltator
 {
     public class CalculationResult

@@ -1,4 +1,4 @@
-// Replacement for the library's missing upload-workbook writer, written for this project (format: the project's service protocol).
+// Writes the upload workbook that the LCA service calculates.
 using System;
 using System.Collections.Generic;
 using System.IO;

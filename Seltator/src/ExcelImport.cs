@@ -1,4 +1,4 @@
-// Replacement for the library's missing result-workbook reader, written for this project (format: the project's service protocol).
+// Reads the result workbook that the LCA service sends back.
 using System;
 using System.Collections.Generic;
 using System.Globalization;

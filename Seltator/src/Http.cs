@@ -1,4 +1,4 @@
-// Replacement for the library's missing HTTP client of the LCA service, written for this project (protocol: the project's service protocol).
+// HTTP client of the LCA service.
 using System;
 using System.Collections.Specialized;
 using System.IO;

@@ -1,4 +1,4 @@
-// Replacement for the library's missing material row type (one row of the upload workbook), written for this project.
+// One material row of the upload workbook.
 using System.Collections.Generic;
 
 namespace Seltator

@@ -1,4 +1,4 @@
-// Replacement for the library's missing quintile key (reference equality on purpose: equal rows must not collide), written for this project.
+// Key of a quintile ranking (reference equality on purpose: equal rows must not collide).
 namespace Seltator
 {
     public class QuintileKey

@@ -1,4 +1,4 @@
-// Replacement for the library's missing unit-system enum (thickness units of a request), written for this project.
+// Unit system of a request's thicknesses.
 namespace Seltator
 {
     public enum UnitTypes

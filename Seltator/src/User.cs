@@ -1,4 +1,4 @@
-// Replacement for the library's missing login type (token and expiry kept in the user settings), written for this project.
+// A login: token and expiry, kept in the user settings.
 using System;
 using Seltator.Properties;
 

@@ -1,4 +1,4 @@
-// Replacement for the library's missing settings designer file, written by hand for this project.
+// The library's settings: the login key and its expiry, kept per user, and the service address.
 using System;
 using System.Configuration;
 
