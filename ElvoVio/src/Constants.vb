@@ -14,17 +14,13 @@ Class Constants
     Public Const TXT_EXTENSION As String = ".txt"
 
     ' paths
-    Public Shared ReadOnly FILE_PATH_RESOURCE_DUMP As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Seltator\OneClick LCA\2019", RESOURCE_DUMP)
+    Public Shared ReadOnly FILE_PATH_RESOURCE_DUMP As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), FOLDER, RESOURCE_DUMP)
     ''' <summary>
     ''' Default copy beside the add-in assembly, paired with the per-user path above under the
     ''' roaming application data folder.
     ''' </summary>
     Public Shared ReadOnly FILE_PATH_DEFAULT_RESOURCE_DUMP As String = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), RESOURCE_DUMP)
-    ''' <summary>
-    ''' The per-user paths repeat the folder literal instead of using FOLDER, so changing FOLDER
-    ''' alone moves none of them.
-    ''' </summary>
-    Public Shared ReadOnly FILE_PATH_SPECIAL_RULES As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Seltator\OneClick LCA\2019", SPECIAL_RULES)
+    Public Shared ReadOnly FILE_PATH_SPECIAL_RULES As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), FOLDER, SPECIAL_RULES)
     Public Shared ReadOnly FILE_PATH_DEFAULT_SPECIAL_RULES As String = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), SPECIAL_RULES)
     ''' <summary>
     ''' Host categories whose types can carry compound layer structures in Revit.
@@ -45,7 +41,7 @@ Class Constants
     Public Const CHARACTER_REPLACE_RESERVED As Char = "_"c
     Public Const INI_FILE As String = "Settings.ini"
     Public Const DEFAULT_INI_FILE As String = "DefaultSettings.ini"
-    Public Shared ReadOnly INI_FILE_PATH As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Seltator\OneClick LCA\2019", INI_FILE)
+    Public Shared ReadOnly INI_FILE_PATH As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), FOLDER, INI_FILE)
     ''' <summary>
     ''' Shared ReadOnly paths are computed once, when the class is first used.
     ''' </summary>
@@ -61,7 +57,7 @@ Class Constants
 
     ' Benchmark Dump
     Public Const BENCHMARK_DUMP As String = "benchmarks.xlsx"
-    Public Shared ReadOnly FILE_PATH_BENCHMARK_DUMP As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Seltator\OneClick LCA\2019", BENCHMARK_DUMP)
+    Public Shared ReadOnly FILE_PATH_BENCHMARK_DUMP As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), FOLDER, BENCHMARK_DUMP)
     Public Shared ReadOnly FILE_PATH_DEFAULT_BENCHMARK_DUMP As String = Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), BENCHMARK_DUMP)
 
 End Class
