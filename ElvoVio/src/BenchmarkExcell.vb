@@ -21,7 +21,6 @@ Class BenchmarkExcell
     End Sub
 
     Public Sub CollectBenchmarksFromExcel()
-        Dim benchmarksPath As String = ModPublic.benchmarksPath
         Try
             ' This constructor allows other readers only, so the open fails if another process
             ' holds the file with write access. The failure is reported by the dialog below.
@@ -36,7 +35,7 @@ Class BenchmarkExcell
 
                 ' LastRowNum is the zero-based index of the last row, so this covers every data
                 ' row. A header plus 10 rows gives LastRowNum 10 and a loop over 1..10.
-                For rowNo = 1 To sheet.LastRowNum + 1 - 1
+                For rowNo = 1 To sheet.LastRowNum
                     Dim row = sheet.GetRow(rowNo)
 
                     ' Column ids are positions in the header's Cells list, and each row's cells are
@@ -66,7 +65,7 @@ Class BenchmarkExcell
             If row Is Nothing OrElse BenchIds Is Nothing Then Return Nothing
             ' Numeric cells come back as Double and are turned into text with the current culture.
             ' 42 becomes "42", and 350.7 becomes "350.7" or "350,7".
-            Dim bm = New Benchmark With {
+            Return New Benchmark With {
                 .BenchmarkID = GetResult(row.GetCell(BenchIds.BenchmarkId)).ToString(),
                 .Areas = GetResult(row.GetCell(BenchIds.Areas)).ToString(),
                 .BuildingTypes = GetResult(row.GetCell(BenchIds.BuildingTypes)).ToString(),
@@ -86,7 +85,6 @@ Class BenchmarkExcell
                     {"G", Fix(GetResult(row.GetCell(BenchIds.IndexG)).ToString())}},
                 .BenchmarkSourceInformation = GetResult(row.GetCell(BenchIds.BenchmarkSourceInformation)).ToString()
 }
-            Return bm
         Catch ex As Exception
             TaskDialog.Show("GetFilledBenchmark", ex.Message)
             Return Nothing

@@ -29,8 +29,7 @@ Friend Class BenchmarkManager
                 End If
             Next
         End If
-        Dim benchResult As BenchResult = CalculateGrade(valueToCompare, benchmark)
-        Return benchResult.ToString
+        Return CalculateGrade(valueToCompare, benchmark).ToString
     End Function
 
     Private Function CalculateValueToCompare() As Double
@@ -92,9 +91,9 @@ Friend Class BenchmarkManager
         ' Reset on every call because GetGlobal sets it during selection.
         bmCountry = False
         For Each bm As Benchmark In benchmarks
-            If RuleToCollect1(bm) Then perfectMatchList.Add(bm)
-            If RuleToCollect2(bm) Then matchingCountry.Add(bm)
-            If RuleToCollect3(bm) Then matchingType.Add(bm)
+            If RuleToCollectCountryAndType(bm) Then perfectMatchList.Add(bm)
+            If RuleToCollectCountry(bm) Then matchingCountry.Add(bm)
+            If RuleToCollectType(bm) Then matchingType.Add(bm)
             allBenchmarks.Add(bm)
         Next
 
@@ -115,7 +114,7 @@ Friend Class BenchmarkManager
             ' the full list, not just the matches.
             If selectedBenchmark Is Nothing AndAlso bmCountry Then
                 selectedBenchmark = GetCountry(benchmarks)
-                If selectedBenchmark Is Nothing Then selectedBenchmark = GetGlobal2(benchmarks)
+                If selectedBenchmark Is Nothing Then selectedBenchmark = GetGlobal2019(benchmarks)
             End If
             ' Ties on BenchmarkDate keep the earliest in input order, because OrderByDescending is
             ' stable.
@@ -166,7 +165,7 @@ Friend Class BenchmarkManager
             Return Nothing
         End Try
     End Function
-    Private Function GetGlobal2(bms As IEnumerable(Of Benchmark)) As Benchmark
+    Private Function GetGlobal2019(bms As IEnumerable(Of Benchmark)) As Benchmark
         Try
             Return bms.FirstOrDefault(Function(x) x.BenchmarkName.ToLower.Equals("ch q1 2019 global"))
         Catch ex As Exception
@@ -191,7 +190,7 @@ Friend Class BenchmarkManager
         Return False
     End Function
 
-    Private Function RuleToCollect1(benchmark As Benchmark) As Boolean
+    Private Function RuleToCollectCountryAndType(benchmark As Benchmark) As Boolean
         Dim country As String = selectedCountry
         Dim bt As String = selectedBuildingType
 
@@ -203,14 +202,14 @@ Friend Class BenchmarkManager
            benchmark.BuildingTypes.ToUpper.Contains(bt.ToUpper) Then Return True
         Return False
     End Function
-    Private Function RuleToCollect2(benchmark As Benchmark) As Boolean
+    Private Function RuleToCollectCountry(benchmark As Benchmark) As Boolean
         Dim country As String = selectedCountry
         If String.IsNullOrEmpty(country) Then Return False
         If String.IsNullOrEmpty(benchmark.Areas) Then Return False
         If benchmark.Areas.ToUpper.Contains(country.ToUpper) Then Return True
         Return False
     End Function
-    Private Function RuleToCollect3(benchmark As Benchmark) As Boolean
+    Private Function RuleToCollectType(benchmark As Benchmark) As Boolean
         Dim bt As String = selectedBuildingType
         If String.IsNullOrEmpty(bt) Then Return False
         If String.IsNullOrEmpty(benchmark.BuildingTypes) Then Return False
