@@ -22,23 +22,23 @@ Public Class IniUnitSelector
 
             ' With no "AvailableUnits" key, Volume is the only choice offered.
             If ModPublic.ini.GetKeyValue(id.ToString, "AvailableUnits") IsNot Nothing Then
-                Dim _ncc As String = ModPublic.ini.GetKeyValue(id.ToString, "AvailableUnits")
+                Dim availableUnits As String = ModPublic.ini.GetKeyValue(id.ToString, "AvailableUnits")
 
                 ' These are case-sensitive substring tests, so the order and separators in the
                 ' setting do not matter. A word that appears twice still adds its unit once. The
                 ' list always comes out in the order Volume, Area, Length, Pieces. For example,
                 ' "count;volume" gives Volume then Pieces.
-                If _ncc.Contains("volume") = True Then
+                If availableUnits.Contains("volume") = True Then
                     Un.Add(New UnitInfo("Volume"))
                 End If
-                If _ncc.Contains("area") = True Then
+                If availableUnits.Contains("area") = True Then
                     Un.Add(New UnitInfo("Area"))
                 End If
-                If _ncc.Contains("length") = True Then
+                If availableUnits.Contains("length") = True Then
                     Un.Add(New UnitInfo("Length"))
                 End If
                 ' The setting says "count" but the unit shown in the grid is "Pieces".
-                If _ncc.Contains("count") = True Then
+                If availableUnits.Contains("count") = True Then
                     Un.Add(New UnitInfo("Pieces"))
                 End If
             Else
@@ -640,9 +640,9 @@ Public Class ResultCategoryInfo
 End Class
 ''' <summary>
 ''' The ResultCollection class sits inside this outer class, so callers reach it as
-''' ResultlCategoryCollection.ResultCollection.
+''' ResultCategoryCollection.ResultCollection.
 ''' </summary>
-Public Class ResultlCategoryCollection
+Public Class ResultCategoryCollection
     Public Class ResultCollection
         Private _resultcategories As ObservableCollection(Of ResultCategoryInfo)
         Public Property ResultCategories() As ObservableCollection(Of ResultCategoryInfo)

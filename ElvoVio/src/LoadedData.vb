@@ -6,21 +6,21 @@ Imports System.Linq
 ''' constructor.
 ''' </summary>
 Public Class LoadedData
-    Private ReadOnly _units1 As Dictionary(Of Units, String)
+    Private ReadOnly _quantityUnits As Dictionary(Of Units, String)
     Private ReadOnly _materialUnits As Dictionary(Of Units, String)
     Private ReadOnly _requeredParameters As Dictionary(Of RequeredProperties, String)
     Private Shared _instance As LoadedData = Nothing
 
     Private Sub New()
-        _units1 = New Dictionary(Of Units, String)()
+        _quantityUnits = New Dictionary(Of Units, String)()
         _materialUnits = New Dictionary(Of Units, String)()
         _requeredParameters = New Dictionary(Of RequeredProperties, String)()
         For Each unit As Units In [Enum].GetValues(GetType(Units)).OfType(Of Units)()
 
-            ' skip is left out of Units1 but kept in MaterialUnits, so Units1 has 3 entries and
-            ' MaterialUnits 4.
+            ' skip is left out of QuantityUnits but kept in MaterialUnits, so QuantityUnits has 3
+            ' entries and MaterialUnits 4.
             If unit <> Units.skip Then
-                Units1.Add(unit, GetName(unit))
+                QuantityUnits.Add(unit, GetName(unit))
             End If
 
             MaterialUnits.Add(unit, GetName(unit))
@@ -47,9 +47,9 @@ Public Class LoadedData
     ''' The dictionary itself is returned, so any change a caller makes is seen by every later
     ''' caller.
     ''' </summary>
-    Public ReadOnly Property Units1() As Dictionary(Of Units, String)
+    Public ReadOnly Property QuantityUnits() As Dictionary(Of Units, String)
         Get
-            Return _units1
+            Return _quantityUnits
         End Get
     End Property
 

@@ -19,7 +19,7 @@ Public Class Project
 
     Private _country As String
     Private _buildingtype As String
-    Private _crossarea As Double
+    Private _grossarea As Double
     Private _benchmarkname As String
 
     ''' <summary>
@@ -43,15 +43,15 @@ Public Class Project
         End Set
     End Property
     ''' <summary>
-    ''' The value is backed by _crossarea. No range check is made here, so zero or negative areas
+    ''' The value is backed by _grossarea. No range check is made here, so zero or negative areas
     ''' are kept.
     ''' </summary>
     <Category("Project"), PropertyOrder(3), DisplayName("Gross area")> Public Property GrossArea As Double
         Get
-            Return _crossarea
+            Return _grossarea
         End Get
         Set(value As Double)
-            _crossarea = value
+            _grossarea = value
         End Set
     End Property
     <TypeConverter(GetType(BenchmarkNames)), Category("Project"), PropertyOrder(4), DisplayName("Embodied carbon benchmark")> Public Property BenchmarkName As String
