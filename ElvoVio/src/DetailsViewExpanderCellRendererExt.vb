@@ -26,32 +26,32 @@ Public Class DetailsViewExpanderCellRendererExt
         ' returns Nothing and the GetValue call throws.
         Dim dataGrid As SfDataGrid = TryCast(TableControl.GetType().[GetProperty]("DataGrid", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(TableControl), SfDataGrid)
         Dim defaultMarginFactor As Integer = 1
-        ' marginFactor is passed to GetFontAsString, so it selects the glyph that is drawn.
-        Dim marginFactor As Integer = IconFontHelper.IconFont.DropDownArrow
+        ' The icon-font glyph that GetFontAsString turns into the arrow drawn below.
+        Dim arrowIcon As Integer = IconFontHelper.IconFont.DropDownArrow
         ' The measured size centres the glyph. With a 20-wide cell and a 9.6-wide glyph, CLng
         ' turns 10.4 into 10, and \ 2 gives an offset of 5 from cellRect.X.
         Dim dropDownArrowSize As SizeF
         Dim IconFont As Font = New Font(IconFontHelper.FontFamilies(0), 8.0F, FontStyle.Regular)
         ' DetailsViewExpanderColor is also non-public and is read by reflection.
-        Dim expanderColor As Color = CType(CType(dataGrid.Style, Object).GetType().GetProperty("DetailsViewExpanderColor", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dataGrid.Style), Color)
+        Dim expanderColor As Color = CType(dataGrid.Style.GetType().GetProperty("DetailsViewExpanderColor", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dataGrid.Style), Color)
 
         'Get the Current row associated with current GridColumn
         If TryCast(column.GetType().GetProperty("DataRow", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(column), DataRowBase).IsExpanded = False Then
             ' The vertical position adds defaultMarginFactor (1), converted by
             ' DpiAware.LogicalToDeviceUnits, so the offset follows the display scaling.
-            marginFactor = IconFontHelper.IconFont.Right_Slider
+            arrowIcon = IconFontHelper.IconFont.Right_Slider
 
             'Measure the Arrow Icon with The Icon font 
-            dropDownArrowSize = paint.MeasureString(IconFontHelper.GetFontAsString(marginFactor), IconFont)
+            dropDownArrowSize = paint.MeasureString(IconFontHelper.GetFontAsString(arrowIcon), IconFont)
             'Draw the Beaver  Arror icon with the centered position
-            paint.DrawString(IconFontHelper.GetFontAsString(marginFactor), IconFont, New SolidBrush(expanderColor), (CLng(CDbl(cellRect.Width - dropDownArrowSize.Width)) \ 2 + cellRect.X), (CLng(CDbl(cellRect.Height - dropDownArrowSize.Height)) \ 2 + cellRect.Y + DpiAware.LogicalToDeviceUnits(CSng(defaultMarginFactor))))
+            paint.DrawString(IconFontHelper.GetFontAsString(arrowIcon), IconFont, New SolidBrush(expanderColor), (CLng(CDbl(cellRect.Width - dropDownArrowSize.Width)) \ 2 + cellRect.X), (CLng(CDbl(cellRect.Height - dropDownArrowSize.Height)) \ 2 + cellRect.Y + DpiAware.LogicalToDeviceUnits(CSng(defaultMarginFactor))))
         Else
-            marginFactor = IconFontHelper.IconFont.DropDownArrow
+            arrowIcon = IconFontHelper.IconFont.DropDownArrow
 
             'Measure the Arrow Icon with The Icon font 
-            dropDownArrowSize = paint.MeasureString(IconFontHelper.GetFontAsString(marginFactor), IconFont)
+            dropDownArrowSize = paint.MeasureString(IconFontHelper.GetFontAsString(arrowIcon), IconFont)
             'Draw the Beaver  Arror icon with the centered position
-            paint.DrawString(IconFontHelper.GetFontAsString(marginFactor), IconFont, New SolidBrush(expanderColor), (CLng(CDbl(cellRect.Width - dropDownArrowSize.Width)) \ 2 + cellRect.X), (CLng(CDbl(cellRect.Height - dropDownArrowSize.Height)) \ 2 + cellRect.Y + DpiAware.LogicalToDeviceUnits(CSng(defaultMarginFactor))))
+            paint.DrawString(IconFontHelper.GetFontAsString(arrowIcon), IconFont, New SolidBrush(expanderColor), (CLng(CDbl(cellRect.Width - dropDownArrowSize.Width)) \ 2 + cellRect.X), (CLng(CDbl(cellRect.Height - dropDownArrowSize.Height)) \ 2 + cellRect.Y + DpiAware.LogicalToDeviceUnits(CSng(defaultMarginFactor))))
         End If
     End Sub
 End Class
