@@ -17,7 +17,7 @@ Public Class Mappings
     ''' The drop-down opens as soon as the form loads and stays open, because the closing handler
     ''' cancels every close until bClose permits it.
     ''' </summary>
-    Private Sub Resources_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub Mappings_Load(sender As Object, e As EventArgs) Handles Me.Load
         Try
 
             bClose = False
@@ -132,7 +132,7 @@ Public Class Mappings
         End Try
     End Sub
 
-    Private Sub Resources_Deactivate(sender As Object, e As EventArgs) Handles Me.Deactivate
+    Private Sub Mappings_Deactivate(sender As Object, e As EventArgs) Handles Me.Deactivate
         Try
 
             ' Clicking outside the pop-up closes it without recording a choice.
