@@ -1,4 +1,4 @@
-' Tests of the pane's Login, Results, Graphics, Benchmark and cloud jobs, through the pane as the host
+' Tests of the pane's Login, Results, Graphics, Benchmark and LCA in Cloud, through the pane as the host
 ' example joins it, the stand-in model and the LCA service replacement.
 Imports System.IO
 Imports System.Net
