@@ -70,8 +70,6 @@ namespace Seltator
             }
             else
             {
-                var qtoNames = Enumerable.Empty<string>();
-
                 var ee = new ExcelExport();
                 try
                 {
@@ -214,7 +212,6 @@ namespace Seltator
 
                     var matname = mat.Material;
                     var categoryName = mat.Category;
-                    var familyName = mat.Family;
                     var typeName = mat.Type;
                     var className = mat.Class;
                     // The result unit is lower case, while the cache key keeps upper case. The
@@ -229,8 +226,6 @@ namespace Seltator
                     var resultPercentOfTotal = 0.0;
                     var intensityQuintile = 0;
                     var absoluteQuintile = 0;
-                    var resourceId = mat.ResourceId;
-                    var composite = mat.Composite;
                     var userclassification = mat.UserClassification;
 
                     //IGNORED resources are left out of the quintiles
@@ -271,7 +266,7 @@ namespace Seltator
                     // The share is rounded to one decimal, so 10 out of 30 gives 33.3. If the
                     // total is zero, the double division gives NaN or infinity instead of
                     // throwing.
-                    res.PercentOfTotal = Math.Round((res.ResultAbsolute / (double)totalResultAbsolute) * 100, 1);
+                    res.PercentOfTotal = Math.Round((res.ResultAbsolute / totalResultAbsolute) * 100, 1);
                 }
 
                 // Descending order, so position 1 is the largest value. The order of a new
@@ -420,7 +415,6 @@ namespace Seltator
                                 var mattunit = matres.Unit.ToUpper();
                                 var matthickness = matres.Thickness;
                                 var resultbyvolume = matres.ResultByVolume;
-                                var quantity = material.Quantity;
                                 var label = matres.DataLabel;
                                 var uuid = matres.IdData;
                                 var userclassification = matres.UserClassification;
@@ -457,8 +451,7 @@ namespace Seltator
                                         // upload it again.
                                         if (uuid.Trim() != "")
                                         {
-                                            var quantityvalue = resultbyvolume;
-                                            dictApiCache.Add(ckey, new Tuple<string, string, double, string, string, string>(uuid, label, quantityvalue, userclassification, resultStatus, warning));
+                                            dictApiCache.Add(ckey, new Tuple<string, string, double, string, string, string>(uuid, label, resultbyvolume, userclassification, resultStatus, warning));
                                         }
                                         else
                                         {
@@ -627,7 +620,6 @@ namespace Seltator
         {
 
             Http.getSecurityToken(securitytoken, originatingsystem);
-            var qtoNames = Enumerable.Empty<string>();
 
             var ee = new ExcelExport();
             try
@@ -636,8 +628,7 @@ namespace Seltator
                 ee.FillSheet(fileName, materials, revitversion, addPropnames, grossArea, thicknessUnits);
                 var path = Environment.ExpandEnvironmentVariables("%Appdata%") + @"\Seltator\LCA" + revitversion + @"\" + fileName + ".xlsx";
                 fileName = Path.GetFileName(path);
-                var result = Http.startHttpTask(path, fileName, revitversion, pluginversion);
-                return result;
+                return Http.startHttpTask(path, fileName, revitversion, pluginversion);
             }
             catch (Exception ex)
             {
