@@ -103,8 +103,8 @@ namespace Seltator
         /// </summary>
         private IEnumerable<CalculationResult> UpdateResults(List<MaterialInfo> materials)
         {
-            var totalAreaM2 = 0.0;
-            double variable;
+            var quantity = 0.0;
+            double valuePerUnit;
             string dataUUID, dataLabel, resultStatus, warning;
             var dictIntensityQuintile = new Dictionary<QuintileKey, double>();
             var dictAbsoluteQuintile = new Dictionary<QuintileKey, double>();
@@ -125,44 +125,44 @@ namespace Seltator
                             p.Key.Category == mat.Category && p.Key.Class == mat.Class && p.Key.Name == mat.Material &&
                             p.Key.Type == mat.Type && p.Key.Unit == mat.Unit && p.Key.Thickness == mat.Thickness);
 
-                    variable = centry.Value.Item3;
+                    valuePerUnit = centry.Value.Item3;
                     // Item3 is a per-unit value, so it is multiplied by the quantity that belongs
                     // to the material's unit code. The unit codes are matched in upper case, as
                     // stored in the cache.
                     switch (mat.Unit)
                     {
                         case "M3":
-                            totalAreaM2 = mat.Volume;
+                            quantity = mat.Volume;
                             break;
                         case "M2":
-                            totalAreaM2 = mat.Area;
+                            quantity = mat.Area;
                             break;
                         case "M":
-                            totalAreaM2 = mat.Length;
+                            quantity = mat.Length;
                             break;
                         case "KG":
-                            totalAreaM2 = mat.Mass;
+                            quantity = mat.Mass;
                             break;
                         case "UNIT":
-                            totalAreaM2 = mat.Pcs;
+                            quantity = mat.Pcs;
                             break;
                         case "FT":
-                            totalAreaM2 = mat.LengthFt;
+                            quantity = mat.LengthFt;
                             break;
                         case "SQ FT":
-                            totalAreaM2 = mat.AreaSqFt;
+                            quantity = mat.AreaSqFt;
                             break;
                         case "CU FT":
-                            totalAreaM2 = mat.VolumeCuFt;
+                            quantity = mat.VolumeCuFt;
                             break;
                         case "CU YD":
-                            totalAreaM2 = mat.VolumeCuYd;
+                            quantity = mat.VolumeCuYd;
                             break;
                     }
 
                     // For example, a value of 2.5 per M3 and a volume of 4 gives an absolute
                     // result of 10.
-                    var resultAbsolute = variable * totalAreaM2;
+                    var resultAbsolute = valuePerUnit * quantity;
                     totalResultAbsolute += resultAbsolute;
                 }
 
@@ -175,38 +175,38 @@ namespace Seltator
 
                     dataUUID = qentry.Value.Item1;
                     dataLabel = qentry.Value.Item2;
-                    variable = qentry.Value.Item3;
+                    valuePerUnit = qentry.Value.Item3;
                     resultStatus = qentry.Value.Item5;
                     warning = qentry.Value.Item6;
 
                     switch (mat.Unit)
                     {
                         case "M3":
-                            totalAreaM2 = mat.Volume;
+                            quantity = mat.Volume;
                             break;
                         case "M2":
-                            totalAreaM2 = mat.Area;
+                            quantity = mat.Area;
                             break;
                         case "M":
-                            totalAreaM2 = mat.Length;
+                            quantity = mat.Length;
                             break;
                         case "KG":
-                            totalAreaM2 = mat.Mass;
+                            quantity = mat.Mass;
                             break;
                         case "UNIT":
-                            totalAreaM2 = mat.Pcs;
+                            quantity = mat.Pcs;
                             break;
                         case "FT":
-                            totalAreaM2 = mat.LengthFt;
+                            quantity = mat.LengthFt;
                             break;
                         case "SQ FT":
-                            totalAreaM2 = mat.AreaSqFt;
+                            quantity = mat.AreaSqFt;
                             break;
                         case "CU FT":
-                            totalAreaM2 = mat.VolumeCuFt;
+                            quantity = mat.VolumeCuFt;
                             break;
                         case "CU YD":
-                            totalAreaM2 = mat.VolumeCuYd;
+                            quantity = mat.VolumeCuYd;
                             break;
                     }
 
@@ -218,9 +218,9 @@ namespace Seltator
                     // quintile lookups further down compare against this lower-case form.
                     var unit = mat.Unit.ToLower();
                     var thickness = mat.Thickness;
-                    var resultbyvolume = variable;
+                    var resultbyvolume = valuePerUnit;
 
-                    var resultAbsolute = variable * totalAreaM2;
+                    var resultAbsolute = valuePerUnit * quantity;
                     var thicknessvalid = mat.IsValidThickness;
 
                     var resultPercentOfTotal = 0.0;
