@@ -106,14 +106,14 @@ namespace Seltator
             var quantity = 0.0;
             double valuePerUnit;
             string dataUUID, dataLabel, resultStatus, warning;
+            var dictAbsoluteShareQuintile = new Dictionary<QuintileKey, double>();
             var dictIntensityQuintile = new Dictionary<QuintileKey, double>();
-            var dictAbsoluteQuintile = new Dictionary<QuintileKey, double>();
             var totalResultAbsolute = 0.0;
             try
             {
                 var results = new List<CalculationResult>();
+                dictAbsoluteShareQuintile = new Dictionary<QuintileKey, double>();
                 dictIntensityQuintile = new Dictionary<QuintileKey, double>();
-                dictAbsoluteQuintile = new Dictionary<QuintileKey, double>();
 
                 foreach (var mat in materials)
                 {
@@ -231,10 +231,10 @@ namespace Seltator
                     //IGNORED resources are left out of the quintiles
                     if (resultStatus != "IGNORED")
                     {
-                        // The intensity dictionary is ranked by the absolute result. The absolute
-                        // dictionary is ranked by the per-unit value. Both use the same key.
-                        dictIntensityQuintile.Add(new QuintileKey(categoryName, className, matname, typeName, unit, thickness, resultAbsolute), resultAbsolute);
-                        dictAbsoluteQuintile.Add(new QuintileKey(categoryName, className, matname, typeName, unit, thickness, resultAbsolute), resultbyvolume);
+                        // The absolute-share dictionary is ranked by the absolute result and the
+                        // intensity dictionary by the per-unit value. Both use the same key.
+                        dictAbsoluteShareQuintile.Add(new QuintileKey(categoryName, className, matname, typeName, unit, thickness, resultAbsolute), resultAbsolute);
+                        dictIntensityQuintile.Add(new QuintileKey(categoryName, className, matname, typeName, unit, thickness, resultAbsolute), resultbyvolume);
                     }
 
                     var res = new CalculationResult
@@ -272,7 +272,7 @@ namespace Seltator
                 // Descending order, so position 1 is the largest value. The order of a new
                 // Dictionary's enumeration follows insertion when nothing is removed, which this
                 // loop relies on.
-                dictIntensityQuintile = dictIntensityQuintile.OrderByDescending(x => x.Value).ToDictionary(x => x.Key, x => x.Value);
+                dictAbsoluteShareQuintile = dictAbsoluteShareQuintile.OrderByDescending(x => x.Value).ToDictionary(x => x.Key, x => x.Value);
 
                 //RVT-285 quintiles result coloring
                 var location = 1;
@@ -280,37 +280,37 @@ namespace Seltator
                 // For 7 entries cut is 1.4, which puts position 1 in group 1, positions 2 to 3 in
                 // group 2, position 4 in group 3, positions 5 to 6 in group 4 and position 7 in
                 // group 5.
-                var cut = dictIntensityQuintile.Count / 5d;
-                foreach (var uniquema in dictIntensityQuintile)
+                var cut = dictAbsoluteShareQuintile.Count / 5d;
+                foreach (var uniquema in dictAbsoluteShareQuintile)
                 {
                     // The result is found by its class, name, type, unit and absolute value.
                     // Category and thickness are not compared, so the first matching result
                     // receives the group.
-                    var qinq = results.FirstOrDefault(p =>
+                    var match = results.FirstOrDefault(p =>
                             p.Class == uniquema.Key.Class && p.IFCMaterial == uniquema.Key.Name && p.Type == uniquema.Key.Type &&
                             p.Unit == uniquema.Key.Unit && p.ResultAbsolute == uniquema.Key.Absolute);
-                    if (qinq != null)
+                    if (match != null)
                     {
                         // This ranking, by absolute result, is written to AbsoluteShareQuintile.
                         if (location <= Math.Round((decimal)(cut)))
                         {
-                            qinq.AbsoluteShareQuintile = 1;
+                            match.AbsoluteShareQuintile = 1;
                         }
                         else if (location > Math.Round((decimal)(cut)) && location <= Math.Round((decimal)(2 * cut)))
                         {
-                            qinq.AbsoluteShareQuintile = 2;
+                            match.AbsoluteShareQuintile = 2;
                         }
                         else if (location > Math.Round((decimal)(2 * cut)) && location <= Math.Round((decimal)(3 * cut)))
                         {
-                            qinq.AbsoluteShareQuintile = 3;
+                            match.AbsoluteShareQuintile = 3;
                         }
                         else if (location > Math.Round((decimal)(3 * cut)) && location <= Math.Round((decimal)(4 * cut)))
                         {
-                            qinq.AbsoluteShareQuintile = 4;
+                            match.AbsoluteShareQuintile = 4;
                         }
                         else
                         {
-                            qinq.AbsoluteShareQuintile = 5;
+                            match.AbsoluteShareQuintile = 5;
                         }
                     }
                     // The position advances even when no result matched, so the group boundaries
@@ -320,37 +320,37 @@ namespace Seltator
 
                 // Ranks by the per-unit value. The group assigned below is written to
                 // IntensityQuintile.
-                dictAbsoluteQuintile = dictAbsoluteQuintile.OrderByDescending(x => x.Value).ToDictionary(x => x.Key, x => x.Value);
+                dictIntensityQuintile = dictIntensityQuintile.OrderByDescending(x => x.Value).ToDictionary(x => x.Key, x => x.Value);
 
                 //RVT-285 quintiles result coloring
                 location = 1;
-                cut = dictAbsoluteQuintile.Count / 5d;
-                foreach (var uniquema in dictAbsoluteQuintile)
+                cut = dictIntensityQuintile.Count / 5d;
+                foreach (var uniquema in dictIntensityQuintile)
                 {
-                    var qabs = results.FirstOrDefault(p =>
+                    var match = results.FirstOrDefault(p =>
                             p.Class == uniquema.Key.Class && p.IFCMaterial == uniquema.Key.Name && p.Type == uniquema.Key.Type &&
                             p.Unit == uniquema.Key.Unit && p.ResultAbsolute == uniquema.Key.Absolute);
-                    if (qabs != null)
+                    if (match != null)
                     {
                         if (location <= Math.Round((decimal)(cut)))
                         {
-                            qabs.IntensityQuintile = 1;
+                            match.IntensityQuintile = 1;
                         }
                         else if (location > Math.Round((decimal)(cut)) && location <= Math.Round((decimal)(2 * cut)))
                         {
-                            qabs.IntensityQuintile = 2;
+                            match.IntensityQuintile = 2;
                         }
                         else if (location > Math.Round((decimal)(2 * cut)) && location <= Math.Round((decimal)(3 * cut)))
                         {
-                            qabs.IntensityQuintile = 3;
+                            match.IntensityQuintile = 3;
                         }
                         else if (location > Math.Round((decimal)(3 * cut)) && location <= Math.Round((decimal)(4 * cut)))
                         {
-                            qabs.IntensityQuintile = 4;
+                            match.IntensityQuintile = 4;
                         }
                         else
                         {
-                            qabs.IntensityQuintile = 5;
+                            match.IntensityQuintile = 5;
                         }
                     }
                     location++;
