@@ -1,4 +1,4 @@
-// Tests of the rules the jobs rest on: cache keys, unit-code quantity selection and quintile assignment.
+// Tests of the cache keys, unit-code quantity selection and quintile assignment.
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;

@@ -1,4 +1,4 @@
-// Tests of the jobs of Seltator.Interface against the LCA service replacement.
+// Tests of Seltator.Interface against the LCA service replacement.
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -11,11 +11,11 @@ using Xunit;
 namespace Seltator.Tests
 {
     [Collection("service")]
-    public class JobTests
+    public class InterfaceTests
     {
         private readonly ServiceFixture fx;
 
-        public JobTests(ServiceFixture fx)
+        public InterfaceTests(ServiceFixture fx)
         {
             this.fx = fx;
         }
