@@ -112,10 +112,10 @@ Class Ribbon
         Dim register1 As DockablePaneProviderData = New DockablePaneProviderData
         Try
             Dim ucLCA As MainPage = New MainPage()
-            register1.EditorInteraction = New EditorInteraction(CType(1, EditorInteractionType))
+            register1.EditorInteraction = New EditorInteraction(EditorInteractionType.KeepAlive)
             register1.FrameworkElement = ucLCA
             register1.InitialState = New DockablePaneState()
-            register1.InitialState.DockPosition = CType(59421, DockPosition)
+            register1.InitialState.DockPosition = DockPosition.Right
 
             ' This GUID must match the ids used in OnDocumentOpened and
             ' OnDockableFrameVisibilityChanged. If they differ, the pane lookup and the visibility
