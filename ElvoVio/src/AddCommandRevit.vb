@@ -30,8 +30,7 @@ Public Class RegisterDockableWindow
 
         ' The MainPage instance itself is the provider, so MainPage has to implement
         ' IDockablePaneProvider.
-        Dim pa As IDockablePaneProvider = m_MyDockableWindow
-        commandData.Application.RegisterDockablePane(id, "LCA", pa)
+        commandData.Application.RegisterDockablePane(id, "LCA", m_MyDockableWindow)
 
         Return Result.Succeeded
     End Function
@@ -85,8 +84,8 @@ Public Class ShowCloud
             ' ucLCA is created.
             Dim dockablePane As DockablePane = commandData.Application.GetDockablePane(dpid)
 
-            Dim LCAin3D As ucLCA = New ucLCA
-            LCAin3D.LCAinCloud(True)
+            Dim lca As ucLCA = New ucLCA
+            lca.LCAinCloud(True)
 
         Catch ex As Exception
             MessageBox.Show("In order to launch the plugin, please open a Revit model while Revit application is already open. The plugin will be then available to be used with all open models", "Information", MessageBoxButtons.OK, MessageBoxIcon.Information)

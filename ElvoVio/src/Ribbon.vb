@@ -28,24 +28,23 @@ Class Ribbon
         buttonData.LargeImage = BitmapToImageSource(My.Resources.LCA)
         buttonData.ToolTip = "Review, filter and assign your materials in Revit for your accurate, LEED-, BREEAM- and standards-compliant Life-Cycle Assessments with SeltaDex. You can also add supplementary data not included in your model on the cloud easily"
 
-        Dim buttonData1 = New PushButtonData("Cloud", "LCA in Cloud", thisAssemblyPath, "ElvoVio.ShowCloud")
-        buttonData1.LargeImage = BitmapToImageSource(My.Resources.cloud)
-        buttonData1.ToolTip = "Send material quantities to SeltaDex and do run LCA easily on the cloud. Filter, edit or disambiguate materials on the cloud. You can also use this to send the data to another user with their Send Me Data from BIM capability (requires the corresponding license from receiving user). Export quantities based on the last selected scope"
+        Dim cloudButtonData = New PushButtonData("Cloud", "LCA in Cloud", thisAssemblyPath, "ElvoVio.ShowCloud")
+        cloudButtonData.LargeImage = BitmapToImageSource(My.Resources.cloud)
+        cloudButtonData.ToolTip = "Send material quantities to SeltaDex and do run LCA easily on the cloud. Filter, edit or disambiguate materials on the cloud. You can also use this to send the data to another user with their Send Me Data from BIM capability (requires the corresponding license from receiving user). Export quantities based on the last selected scope"
 
-        Dim buttonData2 = New PushButtonData("Help", "Help", thisAssemblyPath, "ElvoVio.ShowHelp")
-        buttonData2.LargeImage = BitmapToImageSource(My.Resources.help)
+        Dim helpButtonData = New PushButtonData("Help", "Help", thisAssemblyPath, "ElvoVio.ShowHelp")
+        helpButtonData.LargeImage = BitmapToImageSource(My.Resources.help)
         Dim contextHelp As ContextualHelp = New ContextualHelp(ContextualHelpType.Url, "https://support.example/integrations/")
-        buttonData2.SetContextualHelp(contextHelp)
-        buttonData2.ToolTip = "Access SeltaDex online support library and contact customer support"
+        helpButtonData.SetContextualHelp(contextHelp)
+        helpButtonData.ToolTip = "Access SeltaDex online support library and contact customer support"
 
 
         ribbonPanel.AddItem(buttonData)
-        ribbonPanel.AddItem(buttonData1)
-        ribbonPanel.AddItem(buttonData2)
+        ribbonPanel.AddItem(cloudButtonData)
+        ribbonPanel.AddItem(helpButtonData)
 
         ''OWN PANEL FOR MY APPLICATION
-        Dim register1 As DockablePaneProviderData = New DockablePaneProviderData
-        Dim ucLCA As MainPage = New MainPage()
+        Dim page As MainPage = New MainPage()
 
         uiapp = app
 
@@ -109,19 +108,19 @@ Class Ribbon
     End Function
 
     Private Sub OnApplicationInitialized(sender As Object, e As ApplicationInitializedEventArgs)
-        Dim register1 As DockablePaneProviderData = New DockablePaneProviderData
+        Dim paneProviderData As DockablePaneProviderData = New DockablePaneProviderData
         Try
-            Dim ucLCA As MainPage = New MainPage()
-            register1.EditorInteraction = New EditorInteraction(EditorInteractionType.KeepAlive)
-            register1.FrameworkElement = ucLCA
-            register1.InitialState = New DockablePaneState()
-            register1.InitialState.DockPosition = DockPosition.Right
+            Dim page As MainPage = New MainPage()
+            paneProviderData.EditorInteraction = New EditorInteraction(EditorInteractionType.KeepAlive)
+            paneProviderData.FrameworkElement = page
+            paneProviderData.InitialState = New DockablePaneState()
+            paneProviderData.InitialState.DockPosition = DockPosition.Right
 
             ' This GUID must match the ids used in OnDocumentOpened and
             ' OnDockableFrameVisibilityChanged. If they differ, the pane lookup and the visibility
             ' filter stop matching.
             dpid = New DockablePaneId(New Guid("72829CEC-8635-4B70-833D-C88D6481713D"))
-            uiapp.RegisterDockablePane(dpid, "SeltaDex by Seltator Ltd " + Chr(169) + " 2021", ucLCA)
+            uiapp.RegisterDockablePane(dpid, "SeltaDex by Seltator Ltd " + Chr(169) + " 2021", page)
         Catch ex As Exception
 
         End Try
