@@ -23,18 +23,18 @@ Module ModMaterials
 
         Dim structureMaterial As Material
         Dim revitFamily As String
-        Dim revitCategory As String
+        Dim structuralMaterial As String
         Dim revitType As String = ""
         Dim familyName As String = ""
         Dim isSplitted As Boolean
         Dim isIncluded As Boolean
-        Dim isClassified As Boolean = False
+        Dim isPart As Boolean = False
         Dim hostElement As Element = Nothing
 
         ' Material names treated as excluded, compared in lowercase after underscores are removed.
-        Dim excludedCategories As New StringCollection
-        excludedCategories.Add("air")
-        excludedCategories.Add("logo")
+        Dim excludedMaterials As New StringCollection
+        excludedMaterials.Add("air")
+        excludedMaterials.Add("logo")
 
         Try
             Dim elements As IList(Of Element) = GetElements(doc)
@@ -74,12 +74,12 @@ Module ModMaterials
                     Dim otherElementList = revitElements.Concat(otherElementsFiltered)
 
                     For Each element As Element In revitElements
-                        isClassified = False
+                        isPart = False
 
                         Dim elementId As Integer = element.Id.IntegerValue
 
                         revitFamily = "System"
-                        revitCategory = ""
+                        structuralMaterial = ""
                         revitType = ""
                         familyName = ""
 
@@ -96,7 +96,7 @@ Module ModMaterials
                             ' Family instances take their structural material type from the
                             ' family. Other elements take it from their structural material below,
                             ' and it stays empty if that lookup throws.
-                            revitCategory = fam.StructuralMaterialType.ToString
+                            structuralMaterial = fam.StructuralMaterialType.ToString
                             familyName = revitFamily
                         Else
                             Dim systemFamily = GetSystemFamily(element, doc)
@@ -107,11 +107,11 @@ Module ModMaterials
                             End If
                         End If
 
-                        If revitCategory = "" Then
+                        If structuralMaterial = "" Then
                             Try
-                                revitCategory = GetMaterialType(GetStructuralMaterialFromElement(element, doc)).ToString
+                                structuralMaterial = GetMaterialType(GetStructuralMaterialFromElement(element, doc)).ToString
                             Catch ex As Exception
-                                revitCategory = ""
+                                structuralMaterial = ""
                             End Try
                         End If
 
@@ -129,12 +129,12 @@ Module ModMaterials
                         ' Per-family settings override the category's split, included and unit
                         ' values. A family that is not listed keeps split and included True and
                         ' uses the category unit.
-                        Dim revitCategoryData = category.Families.FirstOrDefault(Function(p) p.Name = familyName)
+                        Dim familySettings = category.Families.FirstOrDefault(Function(p) p.Name = familyName)
 
-                        If Not revitCategoryData Is Nothing Then
-                            isSplitted = revitCategoryData.Split
-                            isIncluded = revitCategoryData.Included
-                            u = revitCategoryData.Unit
+                        If Not familySettings Is Nothing Then
+                            isSplitted = familySettings.Split
+                            isIncluded = familySettings.Included
+                            u = familySettings.Unit
                         End If
 
                         ' Curtain panels and mullions are collected through their host wall by
@@ -158,11 +158,11 @@ Module ModMaterials
                                 If TypeOf element Is Part Then
                                     ' A part is reported against the host of its first source
                                     ' element, and hostElement replaces the part in the row's
-                                    ' element list. isClassified is reset for each element, but
+                                    ' element list. isPart is reset for each element, but
                                     ' hostElement keeps its last value.
                                     Dim sourceElementId As ElementId = TryCast(element, Part).GetSourceElementIds().FirstOrDefault().HostElementId
                                     hostElement = doc.GetElement(sourceElementId)
-                                    isClassified = True
+                                    isPart = True
                                 End If
                             End If
 
@@ -258,7 +258,7 @@ Module ModMaterials
                                 End If
 
                                 Dim thickness As Double = 0
-                                Dim rebarIsCalculatedThickness As Double = 0
+                                Dim thicknessIn As Double = 0
                                 Dim isCalculated As Boolean = False
 
                                 ' Doors and Structural Foundations read the type's "Thickness",
@@ -270,7 +270,7 @@ Module ModMaterials
                                     Dim thicknessParameter = eltType.LookupParameter("Thickness")
                                     If Not thicknessParameter Is Nothing Then
                                         thickness = Math.Round(thicknessParameter.AsDouble * 304.8, 0)
-                                        rebarIsCalculatedThickness = Math.Round(thickness / 25.4, 2)
+                                        thicknessIn = Math.Round(thickness / 25.4, 2)
                                         isCalculated = True
                                     End If
                                 End If
@@ -280,7 +280,7 @@ Module ModMaterials
                                     Dim thicknessParameter = eltType.LookupParameter("Width")
                                     If Not thicknessParameter Is Nothing Then
                                         thickness = Math.Round(thicknessParameter.AsDouble * 304.8, 0)
-                                        rebarIsCalculatedThickness = Math.Round(thickness / 25.4, 2)
+                                        thicknessIn = Math.Round(thickness / 25.4, 2)
                                         isCalculated = True
                                     End If
                                 End If
@@ -291,7 +291,7 @@ Module ModMaterials
 
                                 ' Names are compared after removing underscores, trimming and
                                 ' lowercasing, so "Air_" and " AIR" both match "air".
-                                If excludedCategories.Contains(materialName.Trim.ToLower) Then
+                                If excludedMaterials.Contains(materialName.Trim.ToLower) Then
                                     Continue For
                                 End If
 
@@ -319,7 +319,7 @@ Module ModMaterials
                                         ' m² gives 0.2 m, stored as 200 mm and 7.87 in. This runs
                                         ' only when no type parameter has set a thickness.
                                         thickness = Math.Round(volume / area * 1000, 0)
-                                        rebarIsCalculatedThickness = Math.Round(thickness / 25.4, 2)
+                                        thicknessIn = Math.Round(thickness / 25.4, 2)
                                         isCalculated = True
                                     End If
                                 End If
@@ -337,15 +337,15 @@ Module ModMaterials
                                 ' When the element was a part, the row's element list holds its
                                 ' host instead of the part.
                                 Dim list = New List(Of Element)
-                                If Not isClassified Then
+                                If Not isPart Then
                                     list.Add(element)
                                 Else
                                     list.Add(hostElement)
                                 End If
 
                                 Dim elknotes = ""
-                                Dim typeParameters = GetElementParameters(element)
-                                Dim instanceParameters As New Dictionary(Of String, String)
+                                Dim elementParameters = GetElementParameters(element)
+                                Dim materialParameters As New Dictionary(Of String, String)
                                 Dim userClassificationCost As Double = unitCostValue
                                 Dim classificationValue As String = userClassificationValue
                                 Dim mappedId As String = ""
@@ -366,7 +366,7 @@ Module ModMaterials
                                     isMapped = True
                                 End If
 
-                                Dim c = New MaterialInfo(elementId, materialName, revitFamily, revitType, className, revitCategory, 1, categoryId, categoryName, u, area, volume, length, mass, pcs, thickness, rebarIsCalculatedThickness, isCalculated, False, True, mappedId, mappedName, isMapped, "", list, elknotes, userClassificationCost, classificationValue, typeParameters, instanceParameters, " ", lengthft, areaSqFt, volumeCuFt, volumeCuYd)
+                                Dim c = New MaterialInfo(elementId, materialName, revitFamily, revitType, className, structuralMaterial, 1, categoryId, categoryName, u, area, volume, length, mass, pcs, thickness, thicknessIn, isCalculated, False, True, mappedId, mappedName, isMapped, "", list, elknotes, userClassificationCost, classificationValue, elementParameters, materialParameters, " ", lengthft, areaSqFt, volumeCuFt, volumeCuYd)
 
                                 ' Rows merge only when all six fields match exactly. Thickness is
                                 ' a Double compared with =, so every thickness is rounded before
@@ -386,7 +386,7 @@ Module ModMaterials
                                     materialItem.VolumeCuFt += c.VolumeCuFt
                                     materialItem.VolumeCuYd += c.VolumeCuYd
                                     materialItem.Pcs += c.Pcs
-                                    If Not isClassified Then
+                                    If Not isPart Then
                                         materialItem.Elements.Add(element)
                                     Else
                                         materialItem.Elements.Add(hostElement)
@@ -426,7 +426,7 @@ Module ModMaterials
                                         Dim materialName As String = structureMaterial.Name
                                         materialName = materialName.Replace("_", "")
 
-                                        If excludedCategories.Contains(materialName.Trim.ToLower) Then
+                                        If excludedMaterials.Contains(materialName.Trim.ToLower) Then
                                             Continue For
                                         End If
 
@@ -462,7 +462,7 @@ Module ModMaterials
                                         End If
 
                                         Dim thickness As Double = 0
-                                        Dim rebarIsCalculatedThickness As Double = 0
+                                        Dim thicknessIn As Double = 0
                                         Dim isCalculated As Boolean = False
                                         Dim cs = GetCompoundStructure(element)
                                         If Not cs Is Nothing Then
@@ -477,10 +477,10 @@ Module ModMaterials
                                                     ' decimal. If they rounded to 0 they would fall
                                                     ' through to the volume / area derivation and the
                                                     ' Area unit fallback below.
-                                                    rebarIsCalculatedThickness = layer.Width * 12
-                                                    thickness = rebarIsCalculatedThickness * 25.4
+                                                    thicknessIn = layer.Width * 12
+                                                    thickness = thicknessIn * 25.4
                                                     isCalculated = True
-                                                    rebarIsCalculatedThickness = Math.Round(rebarIsCalculatedThickness, 2)
+                                                    thicknessIn = Math.Round(thicknessIn, 2)
                                                     If thickness < 1 Then
                                                         thickness = Math.Round(thickness, 1)
                                                     Else
@@ -502,11 +502,11 @@ Module ModMaterials
                                             Dim foundationThicknessParameter = eltType.LookupParameter("Foundation Thickness")
                                             If Not thicknessParameter Is Nothing Then
                                                 thickness = Math.Round(thicknessParameter.AsDouble * 304.8, 0)
-                                                rebarIsCalculatedThickness = Math.Round(thickness / 25.4, 2)
+                                                thicknessIn = Math.Round(thickness / 25.4, 2)
                                             End If
                                             If Not foundationThicknessParameter Is Nothing Then
                                                 thickness = Math.Round(foundationThicknessParameter.AsDouble * 304.8, 0)
-                                                rebarIsCalculatedThickness = Math.Round(thickness / 25.4, 2)
+                                                thicknessIn = Math.Round(thickness / 25.4, 2)
                                             End If
                                         End If
 
@@ -518,7 +518,7 @@ Module ModMaterials
                                             Dim thicknessParameter = eltType.LookupParameter("Thickness")
                                             If Not thicknessParameter Is Nothing Then
                                                 thickness = Math.Round(thicknessParameter.AsDouble * 304.8, 0)
-                                                rebarIsCalculatedThickness = Math.Round(thickness / 25.4, 2)
+                                                thicknessIn = Math.Round(thickness / 25.4, 2)
                                             End If
                                         End If
 
@@ -539,7 +539,7 @@ Module ModMaterials
                                                 ' gives 100 mm. It is skipped when a compound layer
                                                 ' or a type parameter has already set a thickness.
                                                 thickness = Math.Round(materialVolume / materialArea * 1000, 0)
-                                                rebarIsCalculatedThickness = Math.Round(thickness / 25.4, 2)
+                                                thicknessIn = Math.Round(thickness / 25.4, 2)
                                                 isCalculated = True
                                             End If
                                         End If
@@ -558,18 +558,17 @@ Module ModMaterials
                                         If Not structureMaterial Is Nothing Then
 
                                             Dim elementList = New List(Of Element)
-                                            If Not isClassified Then
+                                            If Not isPart Then
                                                 elementList.Add(element)
                                             Else
                                                 elementList.Add(hostElement)
                                             End If
 
                                             Dim elknotes = ""
-                                            Dim typeParameters = GetElementParameters(element)
-                                            ' Split rows carry the material's parameters as
-                                            ' instance parameters. Unsplit rows carry an empty
-                                            ' dictionary.
-                                            Dim instanceParameters As Dictionary(Of String, String) = GetMaterialParameters(structureMaterial)
+                                            Dim elementParameters = GetElementParameters(element)
+                                            ' Split rows carry the material's parameters. Unsplit
+                                            ' rows carry an empty dictionary.
+                                            Dim materialParameters As Dictionary(Of String, String) = GetMaterialParameters(structureMaterial)
                                             Dim userClassificationCost As Double = unitCostValue
                                             Dim classificationValue As String = userClassificationValue
                                             Dim mappedId As String = ""
@@ -584,7 +583,7 @@ Module ModMaterials
                                                 isMapped = True
                                             End If
 
-                                            Dim c = New MaterialInfo(materialId, materialName, revitFamily, revitType, className, revitCategory, 1, categoryId, categoryName, u, materialArea, materialVolume, materialLength, materialMass, materialPcs, thickness, rebarIsCalculatedThickness, isCalculated, False, False, mappedId, mappedName, isMapped, "", elementList, elknotes, userClassificationCost, classificationValue, typeParameters, instanceParameters, " ", materialLengthFt, materialAreaSqFt, materialVolumeCuFt, materialVolumeCuYd)
+                                            Dim c = New MaterialInfo(materialId, materialName, revitFamily, revitType, className, structuralMaterial, 1, categoryId, categoryName, u, materialArea, materialVolume, materialLength, materialMass, materialPcs, thickness, thicknessIn, isCalculated, False, False, mappedId, mappedName, isMapped, "", elementList, elknotes, userClassificationCost, classificationValue, elementParameters, materialParameters, " ", materialLengthFt, materialAreaSqFt, materialVolumeCuFt, materialVolumeCuYd)
 
                                             Dim materialItem = materials.Materials.FirstOrDefault(Function(p) p.Category = categoryName AndAlso p.Class = className AndAlso p.Name = materialName AndAlso p.Type = revitType AndAlso p.Unit = u AndAlso p.Thickness = thickness)
 
@@ -604,7 +603,7 @@ Module ModMaterials
                                                 materialItem.Length = 0
                                                 materialItem.LengthFt = 0
                                                 materialItem.Mass = 0
-                                                If Not isClassified Then
+                                                If Not isPart Then
                                                     materialItem.Elements.Add(element)
                                                 Else
                                                     materialItem.Elements.Add(hostElement)
@@ -681,13 +680,13 @@ Module ModMaterials
     Sub AddCurtainWall(host As Element, elem As Element, doc As Document, matid As ElementId, unit As String)
         Dim revitFamily As String = "System"
         Dim revitType As String = ""
-        Dim revitCategory As String = ""
+        Dim structuralMaterial As String = ""
         Try
 
             Dim categoryName As String = elem.Category.Name
             Dim categoryId As Integer = elem.Category.Id.IntegerValue
 
-            Dim elemType As String = elem.GetType().Name
+            Dim className As String = elem.GetType().Name
             Dim structureMaterial As Material = TryCast(doc.GetElement(matid), Material)
             Dim materialName As String = structureMaterial.Name
             Dim material As String = materialName.Replace("_", "")
@@ -699,7 +698,7 @@ Module ModMaterials
                 Dim eltTypeId As ElementId = elem.GetTypeId()
                 Dim eltType As ElementType = TryCast(doc.GetElement(eltTypeId), ElementType)
                 revitType = eltType.Name
-                revitCategory = fam.StructuralMaterialType.ToString
+                structuralMaterial = fam.StructuralMaterialType.ToString
             Else
                 Dim systemFamily = GetSystemFamily(elem, doc)
                 If Not (systemFamily.Key Is Nothing) Then
@@ -708,11 +707,11 @@ Module ModMaterials
                 End If
             End If
 
-            If revitCategory = "" Then
+            If structuralMaterial = "" Then
                 Try
-                    revitCategory = GetMaterialType(GetStructuralMaterialFromElement(elem, doc)).ToString
+                    structuralMaterial = GetMaterialType(GetStructuralMaterialFromElement(elem, doc)).ToString
                 Catch ex As Exception
-                    revitCategory = ""
+                    structuralMaterial = ""
                 End Try
             End If
 
@@ -727,7 +726,7 @@ Module ModMaterials
             Dim lengthft As Double = 0
             Dim pcs As Integer = 1
             Dim thickness As Double = 0
-            Dim rebarIsCalculatedThickness As Double = 0
+            Dim thicknessIn As Double = 0
             Dim isCalculated As Boolean = False
 
             ' Mullions are reported by volume. Area is cleared so that no thickness is derived,
@@ -747,22 +746,22 @@ Module ModMaterials
             ' over 1 m² gives 20 mm.
             If area > 0 And volume > 0 Then
                 thickness = Math.Round(volume / area * 1000, 0)
-                rebarIsCalculatedThickness = Math.Round(thickness / 25.4, 2)
+                thicknessIn = Math.Round(thickness / 25.4, 2)
                 isCalculated = True
             End If
 
 
             Dim elknotes = ""
             Dim userClassificationValue = ""
-            Dim typeParameters = New Dictionary(Of String, String)
-            Dim instanceParameters = New Dictionary(Of String, String)
+            Dim elementParameters = New Dictionary(Of String, String)
+            Dim materialParameters = New Dictionary(Of String, String)
             Dim elements = New List(Of Element)
             elements.Add(host)
             Dim userClassificationCost As Double
             Dim mappedId As String = ""
             Dim mappedName As String = ""
             Dim isMapped As Boolean = False
-            Dim foundMapping = userMappings.FirstOrDefault(Function(f) f.Category = categoryName AndAlso f.Class = elemType AndAlso f.Name = material AndAlso f.Type = revitType AndAlso f.Unit = unit AndAlso f.Thickness = thickness)
+            Dim foundMapping = userMappings.FirstOrDefault(Function(f) f.Category = categoryName AndAlso f.Class = className AndAlso f.Name = material AndAlso f.Type = revitType AndAlso f.Unit = unit AndAlso f.Thickness = thickness)
 
             If Not foundMapping Is Nothing Then
                 mappedId = foundMapping.Id
@@ -770,9 +769,9 @@ Module ModMaterials
                 isMapped = True
             End If
 
-            Dim d = New MaterialInfo(matid.IntegerValue, material, revitFamily, revitType, elemType, revitCategory, 1, categoryId, categoryName, unit, area, volume, length, mass, pcs, thickness, rebarIsCalculatedThickness, isCalculated, False, False, mappedId, mappedName, isMapped, "", elements, elknotes, userClassificationCost, userClassificationValue, typeParameters, instanceParameters, " ", lengthft, areaSqFt, volumeCuFt, volumeCuYd)
+            Dim d = New MaterialInfo(matid.IntegerValue, material, revitFamily, revitType, className, structuralMaterial, 1, categoryId, categoryName, unit, area, volume, length, mass, pcs, thickness, thicknessIn, isCalculated, False, False, mappedId, mappedName, isMapped, "", elements, elknotes, userClassificationCost, userClassificationValue, elementParameters, materialParameters, " ", lengthft, areaSqFt, volumeCuFt, volumeCuYd)
 
-            Dim materialItem = materials.Materials.FirstOrDefault(Function(f) f.Category = categoryName AndAlso f.Class = elemType AndAlso f.Name = material AndAlso f.Type = revitType AndAlso f.Unit = unit AndAlso f.Thickness = thickness)
+            Dim materialItem = materials.Materials.FirstOrDefault(Function(f) f.Category = categoryName AndAlso f.Class = className AndAlso f.Name = material AndAlso f.Type = revitType AndAlso f.Unit = unit AndAlso f.Thickness = thickness)
 
             If materialItem Is Nothing Then
                 materials.Materials.Add(d)
@@ -805,7 +804,7 @@ Module ModMaterials
     Sub NoMaterials(elem As Element, doc As Document, unit As String)
 
         Dim revitFamily As String = "System"
-        Dim revitCategory As String = ""
+        Dim structuralMaterial As String = ""
 
         Dim length As Double = 0
         Dim lengthft As Double = 0
@@ -830,7 +829,7 @@ Module ModMaterials
             Dim categoryId As Integer = elem.Category.Id.IntegerValue
 
             revitFamily = "System"
-            revitCategory = ""
+            structuralMaterial = ""
 
             Dim famInst As FamilyInstance = TryCast(elem, FamilyInstance)
 
@@ -840,7 +839,7 @@ Module ModMaterials
                 Dim eltType As ElementType = TryCast(elem.Document.GetElement(eltTypeId), ElementType)
                 revitFamily = fam.Name
                 typeName = eltType.Name
-                revitCategory = fam.StructuralMaterialType.ToString
+                structuralMaterial = fam.StructuralMaterialType.ToString
             Else
                 Dim systemFamily = GetSystemFamily(elem, doc)
                 If Not (systemFamily.Key Is Nothing) Then
@@ -854,12 +853,12 @@ Module ModMaterials
             Dim mass As Double = 0
             Dim pcs As Integer = 1
             Dim thickness As Double = 0
-            Dim rebarIsCalculatedThickness As Double = 0
+            Dim thicknessIn As Double = 0
             Dim isCalculated As Boolean = False
 
             If area > 0 And volume > 0 Then
                 thickness = Math.Round(volume / area * 1000, 0)
-                rebarIsCalculatedThickness = Math.Round(thickness / 25.4, 2)
+                thicknessIn = Math.Round(thickness / 25.4, 2)
                 isCalculated = True
             End If
 
@@ -869,8 +868,8 @@ Module ModMaterials
 
             Dim userClassification = ""
             Dim userClassificationValue = ""
-            Dim instanceParameters As New Dictionary(Of String, String)
-            Dim typeParameters = New Dictionary(Of String, String)
+            Dim elementParameters As New Dictionary(Of String, String)
+            Dim materialParameters = New Dictionary(Of String, String)
             Dim userClassificationCost As Double
             Dim mappedId As String = ""
             Dim mappedName As String = ""
@@ -884,7 +883,7 @@ Module ModMaterials
             End If
 
 
-            Dim c2 = New MaterialInfo(itemId, materialName, revitFamily, typeName, className, revitCategory, 1, categoryId, categoryName, unit, area, volume, length, mass, pcs, thickness, rebarIsCalculatedThickness, isCalculated, False, False, mappedId, mappedName, isMapped, "", elements, userClassification, userClassificationCost, userClassificationValue, instanceParameters, typeParameters, " ", lengthft, areaSqFt, volumeCuFt, volumeCuYd)
+            Dim c2 = New MaterialInfo(itemId, materialName, revitFamily, typeName, className, structuralMaterial, 1, categoryId, categoryName, unit, area, volume, length, mass, pcs, thickness, thicknessIn, isCalculated, False, False, mappedId, mappedName, isMapped, "", elements, userClassification, userClassificationCost, userClassificationValue, elementParameters, materialParameters, " ", lengthft, areaSqFt, volumeCuFt, volumeCuYd)
 
             Dim materialItem = materials.Materials.FirstOrDefault(Function(p) p.Category = categoryName AndAlso p.Class = className AndAlso p.Name = materialName AndAlso p.Type = typeName AndAlso p.Unit = unit AndAlso p.Thickness = thickness)
 
@@ -917,20 +916,20 @@ Module ModMaterials
     Sub GetRebars(host As Element, data As RebarHostData, doc As Document, unit As String, split As Boolean)
 
         Dim volume As Double
-        Dim area As Double
+        Dim volumeCuFt As Double
         Dim lengthMeter As Double
-        Dim lengthSqFt As Double
-        Dim length As Double
-        Dim thk As Double
+        Dim lengthFt As Double
+        Dim diameterMm As Double
+        Dim diameterIn As Double
 
         Try
             Dim t As IList(Of Rebar) = data.GetRebarsInHost()
             volume = 0
-            area = 0
+            volumeCuFt = 0
             lengthMeter = 0
-            lengthSqFt = 0
-            length = 0
-            thk = 0
+            lengthFt = 0
+            diameterMm = 0
+            diameterIn = 0
 
             For Each r As Rebar In t
                 Dim barType As RebarBarType = TryCast(doc.GetElement(r.GetTypeId), RebarBarType)
@@ -943,23 +942,22 @@ Module ModMaterials
                     materialName = material.Name
                 End If
                 lengthMeter = r.TotalLength * 0.3048
-                lengthSqFt = r.TotalLength
+                lengthFt = r.TotalLength
                 ' Diameter in feet times 12 is inches, and times 304.8 (line below) is
                 ' millimetres. AddRebar gets the millimetre value as thickness and the inch value
                 ' as thicknessin, so bars of different diameters land in separate rows. Example:
                 ' 0.05 ft is 0.6 in and 15.24 mm, later rounded to 15 mm.
-                thk = barType.BarDiameter * 12
-                length = barType.BarDiameter * 304.8
+                diameterIn = barType.BarDiameter * 12
+                diameterMm = barType.BarDiameter * 304.8
                 ' Bar length in feet times the bar's cross-section (pi times the radius squared,
-                ' radius in feet) gives cubic feet, so "area" holds a volume and is passed on as
-                ' AddRebar's volumecuft. Example: 10 ft of bar with a 0.05 ft diameter gives 10 ×
-                ' 3.1416 × 0.025² ≈ 0.0196 cu ft.
-                area = r.TotalLength * Math.PI * Math.Pow(barType.BarDiameter * 0.5, 2)
+                ' radius in feet) gives cubic feet, passed on as AddRebar's volumecuft. Example:
+                ' 10 ft of bar with a 0.05 ft diameter gives 10 × 3.1416 × 0.025² ≈ 0.0196 cu ft.
+                volumeCuFt = r.TotalLength * Math.PI * Math.Pow(barType.BarDiameter * 0.5, 2)
                 ' Cubic feet to cubic metres: the 0.0196 cu ft above becomes about 0.000556 m³.
-                volume = 0.0283168466 * area
+                volume = 0.0283168466 * volumeCuFt
                 ' Arguments are positional: m³, cubic feet, length in metres, length in feet,
                 ' diameter in mm, diameter in inches. Every bar is reported with unit "Volume".
-                AddRebar(host, r, doc, materialName, volume, area, lengthMeter, lengthSqFt, length, thk, "Volume")
+                AddRebar(host, r, doc, materialName, volume, volumeCuFt, lengthMeter, lengthFt, diameterMm, diameterIn, "Volume")
             Next
 
         Catch ex As Exception
@@ -976,7 +974,7 @@ Module ModMaterials
 
         Dim revitFamily As String = "System"
         Dim revitType As String = ""
-        Dim revitCategory As String = ""
+        Dim structuralMaterial As String = ""
 
         Dim areaSqFt As Double = 0
         Dim volumeCuYd As Double = 0
@@ -986,7 +984,7 @@ Module ModMaterials
             Dim categoryName = elem.Category.Name
             Dim categoryId = elem.Category.Id.IntegerValue
 
-            Dim elemType = elem.GetType.Name
+            Dim className = elem.GetType.Name
             Dim structureMaterial = material
 
             Dim famInst As FamilyInstance = TryCast(elem, FamilyInstance)
@@ -998,7 +996,7 @@ Module ModMaterials
                 Dim eltTypeId As ElementId = elem.GetTypeId()
                 Dim eltType As ElementType = TryCast(doc.GetElement(eltTypeId), ElementType)
                 revitType = eltType.Name
-                revitCategory = fam.StructuralMaterialType.ToString
+                structuralMaterial = fam.StructuralMaterialType.ToString
             Else
                 Dim systemFamily = GetSystemFamily(elem, doc)
                 If Not (systemFamily.Key Is Nothing) Then
@@ -1007,11 +1005,11 @@ Module ModMaterials
                 End If
             End If
 
-            If revitCategory = "" Then
+            If structuralMaterial = "" Then
                 Try
-                    revitCategory = GetMaterialType(GetStructuralMaterialFromElement(elem, doc)).ToString
+                    structuralMaterial = GetMaterialType(GetStructuralMaterialFromElement(elem, doc)).ToString
                 Catch ex As Exception
-                    revitCategory = ""
+                    structuralMaterial = ""
                 End Try
             End If
 
@@ -1025,8 +1023,8 @@ Module ModMaterials
 
             Dim userClassification = ""
             Dim userClassificationValue = ""
-            Dim instanceParameters As New Dictionary(Of String, String)
-            Dim typeParameters As New Dictionary(Of String, String)
+            Dim elementParameters As New Dictionary(Of String, String)
+            Dim materialParameters As New Dictionary(Of String, String)
             Dim elements = New List(Of Element)
             ' The row points to the host element, not to the bar.
             elements.Add(host)
@@ -1034,7 +1032,7 @@ Module ModMaterials
             Dim mappedId As String = ""
             Dim mappedName As String = ""
             Dim isMapped As Boolean = False
-            Dim foundMapping = userMappings.FirstOrDefault(Function(f) f.Category = categoryName AndAlso f.Class = elemType AndAlso f.Name = structureMaterial AndAlso f.Type = revitType AndAlso f.Unit = unit AndAlso f.Thickness = thickness)
+            Dim foundMapping = userMappings.FirstOrDefault(Function(f) f.Category = categoryName AndAlso f.Class = className AndAlso f.Name = structureMaterial AndAlso f.Type = revitType AndAlso f.Unit = unit AndAlso f.Thickness = thickness)
 
             If Not foundMapping Is Nothing Then
                 mappedId = foundMapping.Id
@@ -1042,9 +1040,9 @@ Module ModMaterials
                 isMapped = True
             End If
 
-            Dim d = New MaterialInfo(elem.Id.IntegerValue, structureMaterial, revitFamily, revitType, elemType, revitCategory, 1, categoryId, categoryName, unit, area, volume, length, mass, pcs, thickness, thicknessin, isCalculated, False, False, mappedId, mappedName, isMapped, "", elements, userClassification, userClassificationCost, userClassificationValue, instanceParameters, typeParameters, " ", lengthft, areaSqFt, volumecuft, volumeCuYd)
+            Dim d = New MaterialInfo(elem.Id.IntegerValue, structureMaterial, revitFamily, revitType, className, structuralMaterial, 1, categoryId, categoryName, unit, area, volume, length, mass, pcs, thickness, thicknessin, isCalculated, False, False, mappedId, mappedName, isMapped, "", elements, userClassification, userClassificationCost, userClassificationValue, elementParameters, materialParameters, " ", lengthft, areaSqFt, volumecuft, volumeCuYd)
 
-            Dim materialItem = materials.Materials.FirstOrDefault(Function(p) p.Category = categoryName AndAlso p.Class = elemType AndAlso p.Name = structureMaterial AndAlso p.Type = revitType AndAlso p.Unit = unit AndAlso p.Thickness = thickness)
+            Dim materialItem = materials.Materials.FirstOrDefault(Function(p) p.Category = categoryName AndAlso p.Class = className AndAlso p.Name = structureMaterial AndAlso p.Type = revitType AndAlso p.Unit = unit AndAlso p.Thickness = thickness)
 
             If materialItem Is Nothing Then
                 materials.Materials.Add(d)
