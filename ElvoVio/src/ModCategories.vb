@@ -172,10 +172,10 @@ Module ModCategories
                     If categoryName = "Walls" Then
                         Dim typeId As ElementId = item.GetTypeId
                         Dim elemType As ElementType = TryCast(doc.GetElement(typeId), ElementType)
-                        Dim strP As Parameter = elemType?.Parameter(BuiltInParameter.WALL_FUNCTION_PARAM)
+                        Dim wallFunction As Parameter = elemType?.Parameter(BuiltInParameter.WALL_FUNCTION_PARAM)
                         ' An empty or missing wall function is stored as "Unclassified" rather
                         ' than left blank.
-                        If strP Is Nothing OrElse String.IsNullOrEmpty(strP.AsValueString()) Then categoryDescription = "Unclassified" Else categoryDescription = strP.AsValueString()
+                        If wallFunction Is Nothing OrElse String.IsNullOrEmpty(wallFunction.AsValueString()) Then categoryDescription = "Unclassified" Else categoryDescription = wallFunction.AsValueString()
                     End If
 
                     Dim item2 = iniCollection.FirstOrDefault(Function(p) p.Name = categoryName)
@@ -347,9 +347,9 @@ Module ModCategories
     ''' This matches on the parent family name, not the type name, and counts instances in any
     ''' category.
     ''' </summary>
-    Function CountFamilyInstances(doc As Document, familySymbolName As String) As Integer
+    Function CountFamilyInstances(doc As Document, familyName As String) As Integer
         'filter collector for FamilyInstances that match the FamilySymbol
-        Return (From x As Element In (New FilteredElementCollector(doc)).OfClass(GetType(FamilyInstance)) Where CType(x, FamilyInstance).Symbol.Family.Name.Equals(familySymbolName)).Count
+        Return (From x As Element In (New FilteredElementCollector(doc)).OfClass(GetType(FamilyInstance)) Where CType(x, FamilyInstance).Symbol.Family.Name.Equals(familyName)).Count
     End Function
 
 #End Region ' GetCategories

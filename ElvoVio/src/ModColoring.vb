@@ -66,15 +66,15 @@ Module ModColoring
 
                     If resetOverrides = False Then
                         ' Only the RGB channels carry over; the System.Drawing alpha is dropped.
-                        Dim drawingColor As New Color(paintColor.R, paintColor.G, paintColor.B)
-                        ogs.SetProjectionFillColor(drawingColor)
+                        Dim revitColor As New Color(paintColor.R, paintColor.G, paintColor.B)
+                        ogs.SetProjectionFillColor(revitColor)
                         ogs.SetProjectionFillPatternVisible(True)
                         ogs.SetProjectionFillPatternId(solidFillId)
                     End If
 
                     ' Overrides are view-specific and touch only the active view.
-                    For Each id In eles
-                        doc.ActiveView.SetElementOverrides(id.Id, ogs)
+                    For Each ele In eles
+                        doc.ActiveView.SetElementOverrides(ele.Id, ogs)
                     Next
 
                     t.Commit()
@@ -140,14 +140,14 @@ Module ModColoring
                     Dim ogs As New OverrideGraphicSettings()
 
                     If resetOverrides = False Then
-                        Dim drawingColor As New Color(paintColor.R, paintColor.G, paintColor.B)
-                        ogs.SetProjectionFillColor(drawingColor)
+                        Dim revitColor As New Color(paintColor.R, paintColor.G, paintColor.B)
+                        ogs.SetProjectionFillColor(revitColor)
                         ogs.SetProjectionFillPatternVisible(True)
                         ogs.SetProjectionFillPatternId(solidFillId)
                     End If
 
-                    For Each id In eles
-                        doc.ActiveView.SetElementOverrides(id.Id, ogs)
+                    For Each ele In eles
+                        doc.ActiveView.SetElementOverrides(ele.Id, ogs)
                     Next
 
                     t.Commit()

@@ -58,12 +58,12 @@ Module ModElements
 
                 'GET UNCLASSIFIED
                 Dim elementType As ElementType = TryCast(doc.GetElement(selectedElement.GetTypeId()), ElementType)
-                Dim unc As Parameter = elementType.Parameter(BuiltInParameter.ALL_MODEL_TYPE_MARK)
+                Dim typeMark As Parameter = elementType.Parameter(BuiltInParameter.ALL_MODEL_TYPE_MARK)
 
-                If String.IsNullOrEmpty(unc.AsValueString) Then
+                If String.IsNullOrEmpty(typeMark.AsValueString) Then
                     selectedElementCategory = "Unclassified Walls"
                 Else
-                    selectedElementCategory = unc.AsValueString & " Walls"
+                    selectedElementCategory = typeMark.AsValueString & " Walls"
                 End If
             End If
 
@@ -82,10 +82,10 @@ Module ModElements
                 selectedElementType = elementType.Name
             Else
                 'GET SYSTEM FAMILY
-                Dim cont As KeyValuePair(Of String, String) = ModSystemMaterials.GetSystemFamily(selectedElement, doc)
-                If cont.Key IsNot Nothing Then
-                    selectedElementFamily = cont.Key
-                    selectedElementType = cont.Value
+                Dim systemFamily As KeyValuePair(Of String, String) = ModSystemMaterials.GetSystemFamily(selectedElement, doc)
+                If systemFamily.Key IsNot Nothing Then
+                    selectedElementFamily = systemFamily.Key
+                    selectedElementType = systemFamily.Value
                 End If
             End If
 
@@ -103,12 +103,12 @@ Module ModElements
                         If lCompoundStructureLayer.MaterialId.IntegerValue = materialId.IntegerValue Then
 
                             'Create thickness
-                            Dim t12 As Double = lCompoundStructureLayer.Width * 12
+                            Dim thicknessIn As Double = lCompoundStructureLayer.Width * 12
                             ' Layer width is in feet. For example 0.5 ft gives 6 in, then 152.4
                             ' mm, which is rounded to 152.
-                            thickness = t12 * 25.4
+                            thickness = thicknessIn * 25.4
                             'Select the correct rounded value
-                            Dim RoundValue2 = Math.Round(t12, 2)
+                            Dim RoundValue2 = Math.Round(thicknessIn, 2)
                             ' Values under 1 mm keep one decimal. For example 0.024 in is 0.6096
                             ' mm and is stored as 0.6.
                             If thickness < 1 Then

@@ -15,7 +15,7 @@ Module ModFunctions
     ''' Doubles and integers come back as formatted display text, and element ids as their integer
     ''' value.
     ''' </summary>
-    Friend Function GetParameterValue1(param As Parameter) As String
+    Friend Function GetParameterValue(param As Parameter) As String
 
         Select Case param.StorageType
             Case StorageType.Double

@@ -68,7 +68,7 @@ Module ModSharedParameters
 
             ' The commit runs even when Set threw, because the Catch only shows the message.
             tr.Commit()
-            TaskDialog.Show("New Value", GetParameterValue1(para))
+            TaskDialog.Show("New Value", GetParameterValue(para))
         End Using
 
     End Sub
@@ -134,9 +134,9 @@ Module ModSharedParameters
 
             ' Does the Group name matches your Shared Parameters file's group name?
 
-            For Each groupName As DefinitionGroup In sharedParameterGroups
-                If groupName.Name = "Group1" Then
-                    Dim parameterDefinition As ExternalDefinition = groupName.Definitions.Item("Parameter1")
+            For Each sharedParameterGroup As DefinitionGroup In sharedParameterGroups
+                If sharedParameterGroup.Name = "Group1" Then
+                    Dim parameterDefinition As ExternalDefinition = sharedParameterGroup.Definitions.Item("Parameter1")
                     MsgBox("Binding")
                 End If
             Next

@@ -56,21 +56,21 @@ Module ModStructuralMaterial
     Public Function GetMaterialType(material As Material) As MaterialType
 
         Dim structuralMaterial As MaterialType = MaterialType.Unknown
-        Dim list1 As New List(Of String)
-        list1.Add("METAL")
-        Dim list2 As New List(Of String) From {
+        Dim steelClasses As New List(Of String)
+        steelClasses.Add("METAL")
+        Dim timberClasses As New List(Of String) From {
         "WOOD"
     }
-        Dim list3 As New List(Of String) From {
+        Dim concreteClasses As New List(Of String) From {
         "CONCRETE",
         "MASONRY"
     }
         ' ToUpper makes "Concrete" and "concrete" match alike.
-        If list1.Contains(material.MaterialClass.ToUpper()) Then
+        If steelClasses.Contains(material.MaterialClass.ToUpper()) Then
             structuralMaterial = MaterialType.Steel
-        ElseIf list2.Contains(material.MaterialClass.ToUpper()) Then
+        ElseIf timberClasses.Contains(material.MaterialClass.ToUpper()) Then
             structuralMaterial = MaterialType.Timber
-        ElseIf list3.Contains(material.MaterialClass.ToUpper()) Then
+        ElseIf concreteClasses.Contains(material.MaterialClass.ToUpper()) Then
             structuralMaterial = MaterialType.Concrete
 
         End If
