@@ -337,10 +337,8 @@ Module ModCategories
         Dim groupedFamilies As IEnumerable(Of IGrouping(Of String, FamilySymbol)) = fSymbols _
             .GroupBy(Function(e) e.Family.Name)
 
-        Dim dict As Dictionary(Of String, List(Of FamilySymbol)) = groupedFamilies.
+        Return groupedFamilies.
             ToDictionary(Function(e) e.Key, Function(e) e.ToList)
-
-        Return dict
     End Function
 
     ''' <summary>

@@ -9,7 +9,6 @@ Module ModColoring
     Public Sub IntensityQuintile(uiapp As Autodesk.Revit.UI.UIApplication)
 
         Dim uidoc As Autodesk.Revit.UI.UIDocument = uiapp.ActiveUIDocument
-        Dim app As Autodesk.Revit.ApplicationServices.Application = uiapp.Application
         Dim doc As Autodesk.Revit.DB.Document = uidoc.Document
         Dim solidFillId As ElementId = Nothing
         Try
@@ -51,8 +50,7 @@ Module ModColoring
                 ' nothing and the next result is taken.
                 Dim correspondingDbMaterial = materials.Materials.FirstOrDefault(Function(p) p.Class = res.Class AndAlso p.Name = res.Material)
                 If correspondingDbMaterial Is Nothing Then Continue For
-                Dim eles As New List(Of Element)
-                eles = correspondingDbMaterial.Elements
+                Dim eles = correspondingDbMaterial.Elements
 
                 ' One transaction per result, so an exception on a later result leaves the earlier
                 ' colouring committed and the result's own transaction rolled back.
@@ -94,7 +92,6 @@ Module ModColoring
     Public Sub ImpactQuintile(uiapp As Autodesk.Revit.UI.UIApplication)
 
         Dim uidoc As Autodesk.Revit.UI.UIDocument = uiapp.ActiveUIDocument
-        Dim app As Autodesk.Revit.ApplicationServices.Application = uiapp.Application
         Dim doc As Document = uidoc.Document
         Dim solidFillId As ElementId = Nothing
         Try
@@ -130,8 +127,7 @@ Module ModColoring
                 End Select
                 Dim correspondingDbMaterial = materials.Materials.FirstOrDefault(Function(p) p.Class = res.Class AndAlso p.Name = res.Material)
                 If correspondingDbMaterial Is Nothing Then Continue For
-                Dim eles As New List(Of Element)
-                eles = correspondingDbMaterial.Elements
+                Dim eles = correspondingDbMaterial.Elements
 
                 Using t = New Transaction(doc)
 

@@ -34,9 +34,8 @@ Module ModElements
             End If
 
             'Get Unique ID and Id
-            Dim selectedId As Integer = elements(0).IntegerValue
             ' Only the first selected id is used. Any further selected elements are ignored.
-            selectedElementId = selectedId.ToString
+            selectedElementId = elements(0).IntegerValue.ToString
             ElementId = elements(0)
             selectedElement = doc.GetElement(ElementId)
 
@@ -107,8 +106,6 @@ Module ModElements
                             ' Layer width is in feet. For example 0.5 ft gives 6 in, then 152.4
                             ' mm, which is rounded to 152.
                             thickness = thicknessIn * 25.4
-                            'Select the correct rounded value
-                            Dim RoundValue2 = Math.Round(thicknessIn, 2)
                             ' Values under 1 mm keep one decimal. For example 0.024 in is 0.6096
                             ' mm and is stored as 0.6.
                             If thickness < 1 Then
@@ -180,7 +177,6 @@ Module ModElements
 
         Catch ex As Exception
             ' Any exception ends the read silently and leaves the fields filled up to that point.
-            Dim msg = ex.Message
         End Try
     End Sub
 
@@ -190,12 +186,10 @@ Module ModElements
     Friend Sub ClearSelection(uidoc As UIDocument, doc As Document)
 
         Try
-            Dim id As ElementId = ElementId.InvalidElementId
             Dim listOfIds As List(Of ElementId) = New List(Of ElementId)
-            listOfIds.Add(id)
+            listOfIds.Add(ElementId.InvalidElementId)
             uidoc.Selection.SetElementIds(listOfIds)
         Catch ex As Exception
-            Dim msg As String = ex.Message
         End Try
 
     End Sub
@@ -218,10 +212,6 @@ Module ModElements
 
             If elem Is Nothing Then Exit Sub
 
-            Dim et As ElementType = TryCast(doc.GetElement(elem.GetTypeId()), ElementType)
-
-
-            Dim result As Integer = 1
             For Each param In elem.Parameters
                 If param.Definition.Name IsNot Nothing Then
                     ' The first parameter with a given name wins, and later ones with the same
@@ -255,7 +245,6 @@ Module ModElements
                                     .Proptype = paramStorageType.ToString})
                             ParameterList.Add(param)
                         End If
-                        result += 1
                     End If
 
                 End If

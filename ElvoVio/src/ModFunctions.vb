@@ -7,8 +7,7 @@ Module ModFunctions
     ''' gives "86400".
     ''' </summary>
     Friend Function TimeToUnix(ByVal dteDate As Date) As String
-        Dim Result As String = DateDiff(DateInterval.Second, New Date(1970, 1, 1), dteDate)
-        Return Result
+        Return CStr(DateDiff(DateInterval.Second, New Date(1970, 1, 1), dteDate))
     End Function
 
     ''' <summary>

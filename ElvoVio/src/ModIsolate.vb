@@ -75,7 +75,6 @@ Module ModIsolate
                 End If
             End Using
         Catch ex As Exception
-            Dim msg As String = ex.Message
         End Try
 
     End Sub

@@ -61,18 +61,6 @@ Module ModMaterials
                                         Where element.Category IsNot Nothing AndAlso category.BuiltInCategory = element.Category.Id.IntegerValue
                                         Select element
 
-                    Dim mepElementsFiltered = From element In mepElements
-                                              Where element.Category IsNot Nothing AndAlso category.BuiltInCategory = element.Category.Id.IntegerValue
-                                              Select element
-
-                    Dim revitElementList = revitElements.Concat(mepElementsFiltered)
-
-                    Dim otherElementsFiltered = From element In otherElements
-                                                Where element.Category IsNot Nothing AndAlso category.BuiltInCategory = element.Category.Id.IntegerValue
-                                                Select element
-
-                    Dim otherElementList = revitElements.Concat(otherElementsFiltered)
-
                     For Each element As Element In revitElements
                         isPart = False
 
@@ -212,7 +200,6 @@ Module ModMaterials
 
                                         If Not structureMaterial Is Nothing Then
 
-                                            Dim materialId As Integer = structureMaterial.Id.IntegerValue
                                             Dim materialArea As Double = element.GetMaterialArea(structureMaterial.Id, False)
                                             Dim materialVolume As Double = element.GetMaterialVolume(structureMaterial.Id)
 
@@ -985,7 +972,6 @@ Module ModMaterials
             Dim categoryId = elem.Category.Id.IntegerValue
 
             Dim className = elem.GetType.Name
-            Dim structureMaterial = material
 
             Dim famInst As FamilyInstance = TryCast(elem, FamilyInstance)
 
@@ -1032,7 +1018,7 @@ Module ModMaterials
             Dim mappedId As String = ""
             Dim mappedName As String = ""
             Dim isMapped As Boolean = False
-            Dim foundMapping = userMappings.FirstOrDefault(Function(f) f.Category = categoryName AndAlso f.Class = className AndAlso f.Name = structureMaterial AndAlso f.Type = revitType AndAlso f.Unit = unit AndAlso f.Thickness = thickness)
+            Dim foundMapping = userMappings.FirstOrDefault(Function(f) f.Category = categoryName AndAlso f.Class = className AndAlso f.Name = material AndAlso f.Type = revitType AndAlso f.Unit = unit AndAlso f.Thickness = thickness)
 
             If Not foundMapping Is Nothing Then
                 mappedId = foundMapping.Id
@@ -1040,9 +1026,9 @@ Module ModMaterials
                 isMapped = True
             End If
 
-            Dim d = New MaterialInfo(elem.Id.IntegerValue, structureMaterial, revitFamily, revitType, className, structuralMaterial, 1, categoryId, categoryName, unit, area, volume, length, mass, pcs, thickness, thicknessin, isCalculated, False, False, mappedId, mappedName, isMapped, "", elements, userClassification, userClassificationCost, userClassificationValue, elementParameters, materialParameters, " ", lengthft, areaSqFt, volumecuft, volumeCuYd)
+            Dim d = New MaterialInfo(elem.Id.IntegerValue, material, revitFamily, revitType, className, structuralMaterial, 1, categoryId, categoryName, unit, area, volume, length, mass, pcs, thickness, thicknessin, isCalculated, False, False, mappedId, mappedName, isMapped, "", elements, userClassification, userClassificationCost, userClassificationValue, elementParameters, materialParameters, " ", lengthft, areaSqFt, volumecuft, volumeCuYd)
 
-            Dim materialItem = materials.Materials.FirstOrDefault(Function(p) p.Category = categoryName AndAlso p.Class = className AndAlso p.Name = structureMaterial AndAlso p.Type = revitType AndAlso p.Unit = unit AndAlso p.Thickness = thickness)
+            Dim materialItem = materials.Materials.FirstOrDefault(Function(p) p.Category = categoryName AndAlso p.Class = className AndAlso p.Name = material AndAlso p.Type = revitType AndAlso p.Unit = unit AndAlso p.Thickness = thickness)
 
             If materialItem Is Nothing Then
                 materials.Materials.Add(d)
@@ -1177,11 +1163,9 @@ Module ModMaterials
     End Function
 
     Public Function Splitted(element As Element, families As List(Of FamilyInfo)) As Boolean
-        Dim isSplit As Boolean = True
-
         Try
 
-            Return isSplit
+            Return True
 
         Catch ex As Exception
             Return True
@@ -1192,14 +1176,12 @@ Module ModMaterials
     ''' Returns the first parameter of Length type, or Nothing when the element has none.
     ''' </summary>
     Function FindParameter(element As Element) As Parameter
-        Dim output As Parameter = Nothing
-
         For Each parameter As Parameter In element.Parameters
             If parameter.Definition.ParameterType = ParameterType.Length Then
                 Return parameter
             End If
         Next
 
-        Return output
+        Return Nothing
     End Function
 End Module

@@ -5,7 +5,6 @@ Module ModPhases
 
 
     Public Sub FindPhases(uiapp As UIApplication, uidoc As UIDocument, doc As Document, linked As List(Of Document))
-        Dim app As Application = uiapp.Application
         Dim enumerator As IEnumerator
         Try
             ' "Consider all" is stored with no Phase object, so readers must handle Nothing. A

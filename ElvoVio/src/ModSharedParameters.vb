@@ -52,7 +52,6 @@ Module ModSharedParameters
         Dim app As Autodesk.Revit.ApplicationServices.Application = uiapp.Application
         Dim doc As Document = uidoc.Document
         Dim el As Element = doc.GetElement(id)
-        Dim elemType As Element = doc.GetElement(el.GetTypeId)
 
         Dim para As Parameter = el.Parameter(BuiltInParameter.ALL_MODEL_FAMILY_NAME)
 
@@ -168,7 +167,7 @@ Module ModSharedParameters
     ''' </summary>
     Private Function GetParameterInformation(para As Parameter, document As Document) As String
         ' use the ParameterType enumeration to return a String containing some information about the parameter
-        Dim message As String = Convert.ToString(para.Definition.Name) & vbTab
+        Dim message As String = para.Definition.Name & vbTab
 
         Select Case para.StorageType
             Case StorageType.Double

@@ -14,8 +14,7 @@ Module ModSystemMaterials
         Try
             Dim typeId As ElementId = e.GetTypeId()
             Dim type As ElementType = DirectCast(e.Document.GetElement(typeId), ElementType)
-            Dim pName As String = type.FamilyName
-            Return New KeyValuePair(Of String, String)(pName, type.Name)
+            Return New KeyValuePair(Of String, String)(type.FamilyName, type.Name)
         Catch ex As Exception
             Return Nothing
         End Try
