@@ -15,7 +15,7 @@ Public Class Settings
     ''' must contain the words it looks for.
     ''' </summary>
     <Flags>
-    Public Enum TestEnum
+    Public Enum ScopeFlags
         Building = 1
         Mechanical = 2
         Plumbing = 4
@@ -23,7 +23,7 @@ Public Class Settings
         ExternalAreas = 16
     End Enum
 
-    Private _scope As TestEnum
+    Private _scope As ScopeFlags
     Private _composite As Boolean
     Private _ignore2d As Boolean
     Private _units As String
@@ -38,13 +38,13 @@ Public Class Settings
 
     ''' <summary>
     ''' Typed as the enum, so the grid shows member names and e.OldValue.ToString gives the same
-    ''' text as CType(Scope, TestEnum).ToString. An Integer bit sum can be assigned directly.
+    ''' text as CType(Scope, ScopeFlags).ToString. An Integer bit sum can be assigned directly.
     ''' </summary>
-    <Category("Model"), PropertyOrder(1), DisplayName("Scope"), Description("Parts of the model taken into the calculation")> Public Property Scope As TestEnum
+    <Category("Model"), PropertyOrder(1), DisplayName("Scope"), Description("Parts of the model taken into the calculation")> Public Property Scope As ScopeFlags
         Get
             Return _scope
         End Get
-        Set(value As TestEnum)
+        Set(value As ScopeFlags)
             _scope = value
         End Set
     End Property

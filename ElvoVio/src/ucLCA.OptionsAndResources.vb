@@ -81,8 +81,8 @@ Partial Public Class ucLCA
         Next
 
         ' Scope flags are recovered from the enum's name text, not from bits, so each word checked
-        ' below must appear in the Settings.TestEnum member names. "Plumbing" sets scopePiping.
-        Dim ScopeCheck = CType(SettingsInfo.Scope, Settings.TestEnum).ToString
+        ' below must appear in the Settings.ScopeFlags member names. "Plumbing" sets scopePiping.
+        Dim ScopeCheck = CType(SettingsInfo.Scope, Settings.ScopeFlags).ToString
         scopeBuilding = False
         scopeMechanical = False
         scopePiping = False

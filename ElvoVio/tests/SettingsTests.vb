@@ -106,7 +106,7 @@ Public Class SettingsTests
         ShowTab(F.Pane.TabSettings, F.Pane.TabOptions)
         F.UI(Sub() F.Pane.PopulateSettings())
         SetOption("Composite", False)
-        SetOption("Scope", Settings.TestEnum.Building)
+        SetOption("Scope", Settings.ScopeFlags.Building)
         F.UI(Sub() F.Pane.tsbCategories.PerformClick())
         F.TakeDialogs()
     End Sub
@@ -115,7 +115,7 @@ Public Class SettingsTests
     Public Sub OptionsAreSavedAndScopeOrCompositeRecollectCategories()
         ResetOptions()
         SetOption("ShowTypes", False)
-        SetOption("Scope", Settings.TestEnum.Building Or Settings.TestEnum.Plumbing)
+        SetOption("Scope", Settings.ScopeFlags.Building Or Settings.ScopeFlags.Plumbing)
         Assert.Contains(F.TakeDialogs(), Function(d) d.StartsWith("MessageBoxForm: Scope of model"))
         Saved.Reload()
         Assert.False(Saved.showtypes)
@@ -285,10 +285,10 @@ Public Class SettingsTests
     <Fact>
     Public Sub ScopeFlagsIncludeCategoriesByTheirIniGroup()
         ResetOptions()
-        For Each scope In {Settings.TestEnum.Plumbing, Settings.TestEnum.Building Or Settings.TestEnum.ExternalAreas}
+        For Each scope In {Settings.ScopeFlags.Plumbing, Settings.ScopeFlags.Building Or Settings.ScopeFlags.ExternalAreas}
             SetOption("Scope", scope)
             F.UI(Sub() F.Pane.tsbCategories.PerformClick())
-            Dim piping = scope.HasFlag(Settings.TestEnum.Plumbing)
+            Dim piping = scope.HasFlag(Settings.ScopeFlags.Plumbing)
             Assert.Equal(Not piping, Category("Walls").Included)
             Assert.Equal(piping, F.UI(Function() categories.Categories.Any(Function(c) c.Name = "Pipes" AndAlso c.Included)))
             Assert.Equal(scope, F.UI(Function()
