@@ -45,9 +45,9 @@ Partial Public Class ucLCA
             ' All paths sit next to the executing assembly and must be set before the reads and
             ' the cache reset below.
             tempPath = Path.Combine(appPath, "temp.json")
-            materialsPath = Path.Combine(appPath, "resource_dump.json")
+            materialsPath = Path.Combine(appPath, Constants.RESOURCE_DUMP)
             resourcesPath = Path.Combine(appPath, "resources.zip")
-            benchmarksPath = Path.Combine(appPath, "benchmarks.xlsx")
+            benchmarksPath = Path.Combine(appPath, Constants.BENCHMARK_DUMP)
             iniPath = Path.Combine(appPath, "settings.ini")
             xmlPath = Path.Combine(appPath, "settings.xml")
             cachePath = Path.Combine(appPath, "cache.bin")

@@ -42,11 +42,11 @@ Partial Public Class ucLCA
         ' Scope is stored as a bit sum: Building 1, Mechanical 2, Piping 4, Electrical 8, External
         ' 16. For example, Building plus Piping gives 5 and all five give 31.
         Dim selected = 0
-        If scopeBuilding Then selected += 1
-        If scopeMechanical Then selected += 2
-        If scopePiping Then selected += 4
-        If scopeElectrical Then selected += 8
-        If scopeExternal Then selected += 16
+        If scopeBuilding Then selected += Settings.ScopeFlags.Building
+        If scopeMechanical Then selected += Settings.ScopeFlags.Mechanical
+        If scopePiping Then selected += Settings.ScopeFlags.Plumbing
+        If scopeElectrical Then selected += Settings.ScopeFlags.Electrical
+        If scopeExternal Then selected += Settings.ScopeFlags.ExternalAreas
 
         SettingsInfo.Scope = selected
 

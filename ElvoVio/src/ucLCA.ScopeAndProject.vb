@@ -382,7 +382,7 @@ Partial Public Class ucLCA
         tvi.hItem = node.Handle
         ' TVIF_STATE means only state and stateMask are applied. Masking the state-image bits and
         ' setting them to 0 removes the state image, and that image is what draws the checkbox.
-        tvi.mask = &H8
+        tvi.mask = TVIF_STATE
         tvi.stateMask = TVIS_STATEIMAGEMASK
         tvi.state = &H0
         SendMessage(tvw.Handle, TVM_SETITEM, IntPtr.Zero, tvi)
