@@ -38,7 +38,7 @@ Public Class Settings
 
     ''' <summary>
     ''' Typed as the enum, so the grid shows member names and e.OldValue.ToString gives the same
-    ''' text as CType(Scope, ScopeFlags).ToString. An Integer bit sum can be assigned directly.
+    ''' text as Scope.ToString. An Integer bit sum can be assigned directly.
     ''' </summary>
     <Category("Model"), PropertyOrder(1), DisplayName("Scope"), Description("Parts of the model taken into the calculation")> Public Property Scope As ScopeFlags
         Get

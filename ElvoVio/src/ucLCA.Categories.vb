@@ -89,7 +89,7 @@ Partial Public Class ucLCA
         Dim h As Boolean = False
         ' The category comes from the grid's selected item, so the clicked row must also be the
         ' selected row.
-        Dim ci As CategoryInfo = CType(DirectCast(e, GridCancelEventArgs).OriginalSender, SfDataGrid).SelectedItem
+        Dim ci As CategoryInfo = CType(e.OriginalSender, SfDataGrid).SelectedItem
         Dim rowIndex As Integer = e.RowIndex
         Dim recordIndex As Integer = Syncfusion.WinForms.DataGrid.DataGridIndexResolver.ResolveToRecordIndex(SfDataGrid1.TableControl, rowIndex)
         Try
@@ -134,7 +134,7 @@ Partial Public Class ucLCA
     Private Sub childGrid_CellCheckBoxClick(sender As Object, e As Syncfusion.WinForms.DataGrid.Events.CellCheckBoxClickEventArgs) Handles childGrid.CellCheckBoxClick
         ' In the child grid the selected item is a family, so the owning category is read from the
         ' top-level grid's selection.
-        Dim ci As CategoryInfo = DirectCast(Syncfusion.WinForms.DataGrid.Interactivity.SelectionHelper.GetTopLevelParentDataGrid(DirectCast(DirectCast(e, GridCancelEventArgs).OriginalSender, DetailsViewDataGrid)).SelectedItem, CategoryInfo)
+        Dim ci As CategoryInfo = DirectCast(Syncfusion.WinForms.DataGrid.Interactivity.SelectionHelper.GetTopLevelParentDataGrid(DirectCast(e.OriginalSender, DetailsViewDataGrid)).SelectedItem, CategoryInfo)
         'If parent category not included, cancel
         If ci.Included = False Then
             e.Cancel = True
@@ -144,7 +144,7 @@ Partial Public Class ucLCA
     Private Sub SfDataGrid1_CellComboBoxSelectionChanged(sender As Object, e As Syncfusion.WinForms.DataGrid.Events.CellComboBoxSelectionChangedEventArgs) Handles SfDataGrid1.CellComboBoxSelectionChanged
 
 
-        Dim ci As CategoryInfo = CType(DirectCast(e, Syncfusion.WinForms.DataGrid.Events.GridEventArgs).OriginalSender, SfDataGrid).SelectedItem
+        Dim ci As CategoryInfo = CType(e.OriginalSender, SfDataGrid).SelectedItem
         ' The unit text chosen for the category is copied to every one of its families.
         Dim unit As String = DirectCast(e.SelectedItem, UnitInfo).UnitItem
         Dim rowIndex As Integer = e.RowIndex
@@ -209,11 +209,11 @@ Partial Public Class ucLCA
             ' Only "Walls", matched exactly, shows the Func column in the family rows. Every other
             ' category hides it.
             If CType(e.Record, CategoryInfo).Name = "Walls" Then
-                CType(childGrid.Columns("Func"), GridColumnBase).Visible = True
-                CType(SfDataGrid1.Columns("Count"), GridColumnBase).Width = 100
+                childGrid.Columns("Func").Visible = True
+                SfDataGrid1.Columns("Count").Width = 100
             Else
-                CType(childGrid.Columns("Func"), GridColumnBase).Visible = False
-                CType(SfDataGrid1.Columns("Count"), GridColumnBase).Width = 100
+                childGrid.Columns("Func").Visible = False
+                SfDataGrid1.Columns("Count").Width = 100
             End If
         Catch ex As Exception
 
@@ -226,11 +226,11 @@ Partial Public Class ucLCA
             ' Collapsing hides Func for every category, so it is only visible while a Walls row is
             ' expanded.
             If CType(e.Record, CategoryInfo).Name = "Walls" Then
-                CType(childGrid.Columns("Func"), GridColumnBase).Visible = False
-                CType(SfDataGrid1.Columns("Count"), GridColumnBase).Width = 100
+                childGrid.Columns("Func").Visible = False
+                SfDataGrid1.Columns("Count").Width = 100
             Else
-                CType(childGrid.Columns("Func"), GridColumnBase).Visible = False
-                CType(SfDataGrid1.Columns("Count"), GridColumnBase).Width = 100
+                childGrid.Columns("Func").Visible = False
+                SfDataGrid1.Columns("Count").Width = 100
             End If
         Catch ex As Exception
 

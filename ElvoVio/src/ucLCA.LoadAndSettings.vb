@@ -278,7 +278,7 @@ Partial Public Class ucLCA
             SfDataGrid2.ClearSelection()
             SfDataGrid2.CollapseAllGroup()
             ' Calculate the index of the group to expand
-            Dim databaseGroup As List(Of Group) = CType(SfDataGrid2.View.TopLevelGroup, Group).Groups
+            Dim databaseGroup As List(Of Group) = SfDataGrid2.View.TopLevelGroup.Groups
             Dim i = 0
             Dim entryExists As Integer = 0
             Dim backupExists As Integer = 0
@@ -303,13 +303,13 @@ Partial Public Class ucLCA
                 i += 1
             Next
             If found Then
-                Dim expandGroup = CType(SfDataGrid2.View.TopLevelGroup, Group).Groups(entryExists)
+                Dim expandGroup = SfDataGrid2.View.TopLevelGroup.Groups(entryExists)
                 SfDataGrid2.ExpandGroup(expandGroup)
             End If
             ' The backup category is expanded on its own, so up to two groups can open. If both
             ' categories point at the same group, that group is expanded twice.
             If countBackup Then
-                Dim expandGroup = CType(SfDataGrid2.View.TopLevelGroup, Group).Groups(backupExists)
+                Dim expandGroup = SfDataGrid2.View.TopLevelGroup.Groups(backupExists)
                 SfDataGrid2.ExpandGroup(expandGroup)
             End If
 

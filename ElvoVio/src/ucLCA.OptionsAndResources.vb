@@ -82,7 +82,7 @@ Partial Public Class ucLCA
 
         ' Scope flags are recovered from the enum's name text, not from bits, so each word checked
         ' below must appear in the Settings.ScopeFlags member names. "Plumbing" sets scopePiping.
-        Dim ScopeCheck = CType(SettingsInfo.Scope, Settings.ScopeFlags).ToString
+        Dim ScopeCheck = SettingsInfo.Scope.ToString
         scopeBuilding = False
         scopeMechanical = False
         scopePiping = False

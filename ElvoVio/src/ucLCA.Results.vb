@@ -89,7 +89,7 @@ Partial Public Class ucLCA
     End Function
 
     Private Sub SfDataGrid3_SelectionChanged(ByVal sender As Object, ByVal e As Syncfusion.WinForms.DataGrid.Events.SelectionChangedEventArgs) Handles SfDataGrid3.SelectionChanged
-        Dim dataGrid As SfDataGrid = CType(CType(e, GridEventArgs).OriginalSender, SfDataGrid)
+        Dim dataGrid As SfDataGrid = CType(e.OriginalSender, SfDataGrid)
         Dim selecteditems As ObservableCollection(Of Object) = dataGrid.SelectedItems
         ' lcaId comes from the current item alone, even when several rows are selected, and is
         ' blank with no selection. The profile buttons use it.

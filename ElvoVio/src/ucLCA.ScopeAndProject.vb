@@ -35,7 +35,7 @@ Partial Public Class ucLCA
                 Dim blCategoryFound As Boolean = False
                 Dim blCategoryFound2 As Boolean = False
                 Dim f As Group
-                Dim groups = CType(SfDataGrid3.View.TopLevelGroup, Group).Groups
+                Dim groups = SfDataGrid3.View.TopLevelGroup.Groups
                 Dim intGroups As Integer = 0
                 ' Each group's category is read from its first record, which assumes the top level
                 ' is grouped by Category. intGroups counts every group, empty ones too, so it
@@ -58,11 +58,11 @@ Partial Public Class ucLCA
 
                 'Expand the topmost group - this has to be done only once.
                 If blCategoryFound Then
-                    f = CType(SfDataGrid3.View.TopLevelGroup, Group).Groups(intGroupExpanded)
+                    f = SfDataGrid3.View.TopLevelGroup.Groups(intGroupExpanded)
                     SfDataGrid3.ExpandGroup(f)
                 End If
                 If blCategoryFound2 Then
-                    f = CType(SfDataGrid3.View.TopLevelGroup, Group).Groups(intGroupExpanded2)
+                    f = SfDataGrid3.View.TopLevelGroup.Groups(intGroupExpanded2)
                     SfDataGrid3.ExpandGroup(f)
                 End If
 
