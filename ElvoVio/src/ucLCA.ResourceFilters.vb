@@ -31,26 +31,20 @@ Partial Public Class ucLCA
             ' domain match on MaptoFilter is the only filter that always applies.
             ResourceCollection = New ObservableCollection(Of ResourceInfo)(ResourceCollection.Where(Function(item)
                                                                                                         Return item.Domains.Contains(MaptoFilter)
-                                                                                                    End Function).[Select](Function(item)
-                                                                                                                               Return item
-                                                                                                                           End Function))
+                                                                                                    End Function))
 
             ' An empty string means no filter for EPD, material and environment. AssemblyFilter
             ' False keeps all items.
             If EpdFilter <> "" Then
                 ResourceCollection = New ObservableCollection(Of ResourceInfo)(ResourceCollection.Where(Function(item)
                                                                                                              Return item.Epd = EpdFilter
-                                                                                                         End Function).[Select](Function(item)
-                                                                                                                                    Return item
-                                                                                                                                End Function))
+                                                                                                         End Function))
             End If
 
             If MaterialFilter <> "" Then
                 ResourceCollection = New ObservableCollection(Of ResourceInfo)(ResourceCollection.Where(Function(item)
                                                                                                              Return item.SubType = MaterialFilter
-                                                                                                         End Function).[Select](Function(item)
-                                                                                                                                    Return item
-                                                                                                                                End Function))
+                                                                                                         End Function))
             End If
 
             If CountryFilter IsNot Nothing Then
@@ -63,9 +57,7 @@ Partial Public Class ucLCA
                         ResourceCollection = New ObservableCollection(Of ResourceInfo)(ResourceCollection.Where(Function(item)
                                                                                                                     If item.Country Is Nothing Then Return False
                                                                                                                     Return item.Country.Contains(n)
-                                                                                                                End Function).[Select](Function(item)
-                                                                                                                                           Return item
-                                                                                                                                       End Function))
+                                                                                                                End Function))
                     End If
                 Next
             End If
@@ -73,23 +65,18 @@ Partial Public Class ucLCA
             If EnvironmentFilter <> "" Then
                 ResourceCollection = New ObservableCollection(Of ResourceInfo)(ResourceCollection.Where(Function(item)
                                                                                                              Return item.Environment = EnvironmentFilter
-                                                                                                         End Function).[Select](Function(item)
-                                                                                                                                    Return item
-                                                                                                                                End Function))
+                                                                                                         End Function))
             End If
 
             If AssemblyFilter = True Then
                 ResourceCollection = New ObservableCollection(Of ResourceInfo)(ResourceCollection.Where(Function(item)
                                                                                                              Return item.Construction = True
-                                                                                                         End Function).[Select](Function(item)
-                                                                                                                                    Return item
-                                                                                                                                End Function))
+                                                                                                         End Function))
             End If
 
             ' Sorting by ResourceItem comes last, so the list order does not depend on which
             ' filters ran.
-            Dim Sorted = ResourceCollection.OrderBy(Function(n) n.ResourceItem)
-            ResourceCollection = New ObservableCollection(Of ResourceInfo)(Sorted)
+            ResourceCollection = New ObservableCollection(Of ResourceInfo)(ResourceCollection.OrderBy(Function(n) n.ResourceItem))
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "ApplyFilter")
