@@ -152,7 +152,6 @@ Partial Public Class ucLCA
             Graphics.PrimaryXAxis.LabelIntersectAction = Syncfusion.Windows.Forms.Chart.ChartLabelIntersectAction.Rotate
 
             For Each row In results.Results.OrderByDescending(Function(s) s.ResultAbsolute)
-                Dim cat = row.Material
                 Dim value As Double = row.ResultAbsolute
                 If (value > 0) Then
                     ' Ranks below 10 are zero-padded, so labels read "01".."09", then "10"
@@ -265,7 +264,7 @@ Partial Public Class ucLCA
             Else
                 ' The caption and label reset after ApiLogout returns, whatever its result. If
                 ' ApiLogout throws, the catch runs instead and the caption stays "Logout".
-                Dim resultMessage As Seltator.User = interface1.ApiLogout()
+                interface1.ApiLogout()
                 tsbLogin.Text = "Login"
                 tslLogged.Text = ""
             End If
@@ -399,8 +398,7 @@ Partial Public Class ucLCA
                     .AllowGrouping = True
                     .ShowGroupDropArea = False
                 End With
-                Dim sortStep1 As New SortColumnDescription With {.ColumnName = "Category", .SortDirection = ListSortDirection.Ascending}
-                SfDataGrid5.SortColumnDescriptions.Add(sortStep1)
+                SfDataGrid5.SortColumnDescriptions.Add(New SortColumnDescription With {.ColumnName = "Category", .SortDirection = ListSortDirection.Ascending})
                 SfDataGrid5.DataSource = Nothing
                 SfDataGrid5.DataSource = scopeCollection
             End With

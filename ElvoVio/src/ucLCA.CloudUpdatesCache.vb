@@ -157,8 +157,7 @@ Partial Public Class ucLCA
             Dim i As New Seltator.Interface
             Dim filepath As String = System.Environment.ExpandEnvironmentVariables("%Appdata%") & "\\Seltator\\LCA2021\\LCA.xlsx"
             i.TestWriteAll(filepath, revit, plugin)
-            Dim ret As IEnumerable(Of Seltator.CalculationResult) = i.TestGetResults(filepath, revit, plugin)
-            Dim enviImpacts As New Dictionary(Of String, Object)
+            i.TestGetResults(filepath, revit, plugin)
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "TestGetResults")
@@ -317,10 +316,7 @@ Partial Public Class ucLCA
         Dim caches As New CacheCollection
         Dim i As New Seltator.Interface
         Try
-            Dim _cache As Dictionary(Of Seltator.CacheKey, Tuple(Of String, String, Double, String, String, String))
-            _cache = i.TestGetCache(cachePath)
-
-            For Each kvp In _cache
+            For Each kvp In i.TestGetCache(cachePath)
                 Dim cat As String = kvp.Key.Category
                 Dim [Class] As String = kvp.Key.Class
                 Dim name As String = kvp.Key.Name
@@ -335,10 +331,8 @@ Partial Public Class ucLCA
                 Dim status As String = kvp.Value.Item5
                 Dim warning As String = kvp.Value.Item6
 
-                Dim cacheinfo As New CacheInfo(cat, [Class], name, type, unit, thickness, _
-                                               mapped, rbv, id, userclass, status, warning)
-
-                caches.Caches.Add(cacheinfo)
+                caches.Caches.Add(New CacheInfo(cat, [Class], name, type, unit, thickness, _
+                                               mapped, rbv, id, userclass, status, warning))
             Next
             SfDataGrid4.DataSource = Nothing
 
@@ -350,8 +344,6 @@ Partial Public Class ucLCA
 
 
     Private Sub SfDataGrid4_ToolTipOpening(sender As Object, e As ToolTipOpeningEventArgs) Handles SfDataGrid4.ToolTipOpening
-
-        Dim tooltipItem As New Syncfusion.WinForms.Controls.ToolTipItem()
 
         Try
             ' If the tooltip has no items, the exception is ignored and the default font is kept.
@@ -380,6 +372,6 @@ Partial Public Class ucLCA
     Private Async Sub Test()
         ' RevitTask.RunAsync runs the delegate in Revit's API context, where Revit API calls are
         ' allowed, and hands the result back to the caller.
-        Dim elements As List(Of Element) = Await RevitTask.RunAsync(Function(app As UIApplication) New FilteredElementCollector(app.ActiveUIDocument.Document).OfClass(GetType(Family)).ToList())
+        Await RevitTask.RunAsync(Function(app As UIApplication) New FilteredElementCollector(app.ActiveUIDocument.Document).OfClass(GetType(Family)).ToList())
     End Sub
 End Class

@@ -18,7 +18,7 @@ Partial Public Class ucLCA
         ' The default Walls row is added only when the collection is empty, so existing settings
         ' survive a reload.
         If ModPublic.iniCollection.Count = 0 Then
-            ModPublic.iniCollection.Add(New IniInfo("1", "Walls", "volume", "count,area,volume,length", "building", True))
+            ModPublic.iniCollection.Add(New IniInfo(1, "Walls", "volume", "count,area,volume,length", "building", True))
         End If
         Try
             Dim units As New ObservableCollection(Of UnitInfo) From {
@@ -337,10 +337,7 @@ Partial Public Class ucLCA
             ModPublic.results = New ResultCollection
             Dim scopetotals As New List(Of Tuple(Of String, String, Boolean))
 
-            For Each b In results
-            Next
             For Each r As Seltator.CalculationResult In results
-                Dim key = r.IdData
                 Dim ifc = r.IFCMaterial
                 Dim category = r.Category
                 Dim elemType = r.Type
@@ -349,7 +346,6 @@ Partial Public Class ucLCA
                 Dim id = r.IdData
                 Dim api = r.DataLabel
                 Dim usercl = r.UserClassification
-                Dim rstatus = r.ResultStatus
                 ' ResultAbsolute is divided by 1000 and rounded to one decimal, so 12345 becomes
                 ' 12.3. The project total adds up these rounded values and is shown in tons.
                 Dim absk As Double = Math.Round(r.ResultAbsolute / 1000, 1)
@@ -374,8 +370,7 @@ Partial Public Class ucLCA
                     Dim fIC As String 'In few cases the ifc-id (r.IFCMaterial) was being added as the family (m.Family) instead of (k.Family), for most elements family is an empty String ''
                     If Not m Is Nothing Then
                         fIC = m.Family
-                        Dim comp As Boolean = m.Composite
-                        ModPublic.results.Results.Add(New ResultInfo(1, ifc, category, fIC, elemType, clas, absk, intk, abspercent, relshare, absq, warning, id, api, comp, usercl, " ", thk))
+                        ModPublic.results.Results.Add(New ResultInfo(1, ifc, category, fIC, elemType, clas, absk, intk, abspercent, relshare, absq, warning, id, api, m.Composite, usercl, " ", thk))
                         ModPublic.total += absk
                     End If
                     ' A matched material stores the returned data label and is marked as mapped.

@@ -327,8 +327,7 @@ Partial Public Class ucLCA
                     p = New Point(p.X - 800, p.Y)
                 End If
                 msrs.StartPosition = FormStartPosition.Manual
-                Dim xy As Point = SfDataGrid2.PointToScreen(p)
-                msrs.Location = xy
+                msrs.Location = SfDataGrid2.PointToScreen(p)
                 ' Each click opens a new modeless Mappings window.
                 msrs.Show()
             End If

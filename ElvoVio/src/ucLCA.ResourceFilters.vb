@@ -261,11 +261,6 @@ Partial Public Class ucLCA
         numInfo.NumberDecimalDigits = 0
 
         Try
-            Dim unitList1 As ObservableCollection(Of UnitInfo) = New ObservableCollection(Of UnitInfo)()
-            unitList1.Add(New UnitInfo("Volume"))
-            unitList1.Add(New UnitInfo("Area"))
-            unitList1.Add(New UnitInfo("Length"))
-            unitList1.Add(New UnitInfo("Pieces"))
             SfDataGrid1.AutoGenerateColumns = False
             ' Columns are cleared first, so a repeated call does not add the same columns twice.
             SfDataGrid1.Columns.Clear()
