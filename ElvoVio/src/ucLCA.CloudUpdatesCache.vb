@@ -135,7 +135,7 @@ Partial Public Class ucLCA
 
             Dim i As New Seltator.Interface
 
-            i.StartCalculationOnWeb("LCA", apimaterials, revit, plugin, additionalFields, grossArea, thicknessunits, securityToken, OriginatingSystem)
+            i.StartCalculationOnWeb("LCA", apimaterials, revitVersion, pluginVersion, additionalFields, grossArea, thicknessunits, securityToken, OriginatingSystem)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Cloud")
 
@@ -148,7 +148,7 @@ Partial Public Class ucLCA
 
         Dim i As New Seltator.Interface
         Dim filepath As String = System.Environment.ExpandEnvironmentVariables("%Appdata%") & "\\Seltator\\LCA2021\\LCA.xlsx"
-        i.TestWriteExcel(filepath, revit, plugin)
+        i.TestWriteExcel(filepath, revitVersion, pluginVersion)
 
     End Sub
 
@@ -156,8 +156,8 @@ Partial Public Class ucLCA
         Try
             Dim i As New Seltator.Interface
             Dim filepath As String = System.Environment.ExpandEnvironmentVariables("%Appdata%") & "\\Seltator\\LCA2021\\LCA.xlsx"
-            i.TestWriteAll(filepath, revit, plugin)
-            i.TestGetResults(filepath, revit, plugin)
+            i.TestWriteAll(filepath, revitVersion, pluginVersion)
+            i.TestGetResults(filepath, revitVersion, pluginVersion)
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "TestGetResults")

@@ -303,7 +303,7 @@ Partial Public Class ucLCA
             'get results
             Dim results As IEnumerable(Of CalculationResult)
 
-            results = apiInterface.StartCalculationRequest("LCA", ModPublic.apimaterials, revit, plugin, ModPublic.additionalFields, ModPublic.grossArea, thicknessunits, securityToken, OriginatingSystem, ModPublic.bypassCache)
+            results = apiInterface.StartCalculationRequest("LCA", ModPublic.apimaterials, revitVersion, pluginVersion, ModPublic.additionalFields, ModPublic.grossArea, thicknessunits, securityToken, OriginatingSystem, ModPublic.bypassCache)
             ' The cache bypass applies to one request only. It is cleared only when the request
             ' returns without throwing.
             ModPublic.bypassCache = False
@@ -311,7 +311,7 @@ Partial Public Class ucLCA
             ' When the request returns nothing, the result is fetched again with
             ' GetCalculationResult.
             If results Is Nothing Then
-                results = apiInterface.GetCalculationResult("LCA", revit, plugin, securityToken)
+                results = apiInterface.GetCalculationResult("LCA", revitVersion, pluginVersion, securityToken)
 
             End If
 

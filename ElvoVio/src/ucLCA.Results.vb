@@ -292,9 +292,9 @@ Partial Public Class ucLCA
 
 
                 Dim project As New Seltator.Interface
-                ' plugin sends the add-in version with the request. A Nothing result opens no
+                ' pluginVersion sends the add-in version with the request. A Nothing result opens no
                 ' form.
-                Dim result As String = project.TestLcaProfile(lcaId, plugin)
+                Dim result As String = project.TestLcaProfile(lcaId, pluginVersion)
 
                 If result IsNot Nothing Then
                     ' lcaUrl is set before the form is created, so the form sees the new value.
@@ -333,7 +333,7 @@ Partial Public Class ucLCA
 
 
                 Dim project As New Seltator.Interface
-                Dim result As String = project.TestLcaProfile(lcaId, plugin)
+                Dim result As String = project.TestLcaProfile(lcaId, pluginVersion)
 
                 If result IsNot Nothing Then
                     lcaUrl = result

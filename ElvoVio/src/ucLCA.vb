@@ -80,8 +80,8 @@ Partial Public Class ucLCA
     Private Const securityToken As String = "YOUR_SECURITY_TOKEN"
 
     Private Const OriginatingSystem As String = "Revit"
-    Private Const revit As String = "2021"
-    Private Const plugin As String = "v3.0.0"
+    Private Const revitVersion As String = "2021"
+    Private Const pluginVersion As String = "v3.0.0"
     Private thicknessunits As Seltator.UnitTypes
     Private retResources As Integer
 
