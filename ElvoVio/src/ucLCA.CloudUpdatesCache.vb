@@ -323,16 +323,16 @@ Partial Public Class ucLCA
                 Dim type As String = kvp.Key.Type
                 Dim unit As String = kvp.Key.Unit
                 Dim thickness As Double = kvp.Key.Thickness
-                Dim mapped As String = kvp.Value.Item1
-                Dim rbv As String = kvp.Value.Item2
-                ' Item3 of the cached value is the Double shown in the Key column.
-                Dim id As Double = kvp.Value.Item3
+                Dim id As String = kvp.Value.Item1
+                Dim mapped As String = kvp.Value.Item2
+                ' Item3 of the cached value is the per-unit Double shown in the Rbv column.
+                Dim rbv As Double = kvp.Value.Item3
                 Dim userclass As String = kvp.Value.Item4
                 Dim status As String = kvp.Value.Item5
                 Dim warning As String = kvp.Value.Item6
 
                 caches.Caches.Add(New CacheInfo(cat, [Class], name, type, unit, thickness, _
-                                               mapped, rbv, id, userclass, status, warning))
+                                               id, mapped, rbv, userclass, status, warning))
             Next
             SfDataGrid4.DataSource = Nothing
 
