@@ -280,10 +280,10 @@ Partial Public Class ucLCA
             ' Calculate the index of the group to expand
             Dim databaseGroup As List(Of Group) = SfDataGrid2.View.TopLevelGroup.Groups
             Dim i = 0
-            Dim entryExists As Integer = 0
-            Dim backupExists As Integer = 0
+            Dim groupIndex As Integer = 0
+            Dim backupGroupIndex As Integer = 0
             Dim found As Boolean = False
-            Dim countBackup = False
+            Dim backupFound = False
             For Each group As Group In databaseGroup
                 ' Empty groups are skipped because they have no first record to read the category
                 ' from.
@@ -292,30 +292,30 @@ Partial Public Class ucLCA
                     If item.Category = selectedElementCategory Then
                         ' If several groups share the category, the last one wins, since later
                         ' matches overwrite the index.
-                        entryExists = i
+                        groupIndex = i
                         found = True
                     End If
                     If item.Category = selectedElementCategory2 Then
-                        backupExists = i
-                        countBackup = True
+                        backupGroupIndex = i
+                        backupFound = True
                     End If
                 End If
                 i += 1
             Next
             If found Then
-                Dim expandGroup = SfDataGrid2.View.TopLevelGroup.Groups(entryExists)
+                Dim expandGroup = SfDataGrid2.View.TopLevelGroup.Groups(groupIndex)
                 SfDataGrid2.ExpandGroup(expandGroup)
             End If
             ' The backup category is expanded on its own, so up to two groups can open. If both
             ' categories point at the same group, that group is expanded twice.
-            If countBackup Then
-                Dim expandGroup = SfDataGrid2.View.TopLevelGroup.Groups(backupExists)
+            If backupFound Then
+                Dim expandGroup = SfDataGrid2.View.TopLevelGroup.Groups(backupGroupIndex)
                 SfDataGrid2.ExpandGroup(expandGroup)
             End If
 
             ' Underscores are stripped so that a name like "Wall_Core" also matches a row named
             ' "WallCore".
-            Dim secondName = selectedElementName.Replace("_", "")
+            Dim nameNoUnderscores = selectedElementName.Replace("_", "")
             Dim materialsToSelect As New List(Of String)
             For Each material As String In selectedElementMaterials
                 materialsToSelect.Add(material.Replace("_", ""))
@@ -326,7 +326,7 @@ Partial Public Class ucLCA
                 Dim item As MaterialInfo = TryCast(rec.Data, MaterialInfo)
                 ' Name matches need the same class, family and type, and accept the name with or
                 ' without underscores.
-                If selectedElementClass = item.Class AndAlso selectedElementFamily = item.Family AndAlso selectedElementType = item.Type AndAlso (selectedElementName = item.Name Or secondName = item.Name) Then
+                If selectedElementClass = item.Class AndAlso selectedElementFamily = item.Family AndAlso selectedElementType = item.Type AndAlso (selectedElementName = item.Name Or nameNoUnderscores = item.Name) Then
                     SfDataGrid2.SelectedItems.Add(item)
                 End If
                 If selectedElementClass = item.Class AndAlso selectedElementFamily = item.Family AndAlso selectedElementType = item.Type AndAlso selectedElementMaterials.Contains(item.Name) Then

@@ -68,7 +68,7 @@ Partial Public Class ucLCA
 
                 ' Underscores are removed so a model name such as "Concrete_C30" also matches a
                 ' result material "ConcreteC30".
-                Dim selectedElementNameNoSpace As String = selectedElementName.Replace("_", "")
+                Dim selectedElementNameNoUnderscores As String = selectedElementName.Replace("_", "")
                 Dim listMaterialNames As New List(Of String)
                 For Each m In selectedElementMaterials
                     listMaterialNames.Add(m.Replace("_", ""))
@@ -81,7 +81,7 @@ Partial Public Class ucLCA
                     If selectedElementClass = exResult.Class AndAlso
                         selectedElementFamily = exResult.Family AndAlso
                         selectedElementType = exResult.Type AndAlso
-                            (selectedElementName = exResult.Material Or selectedElementNameNoSpace = exResult.Material) Then
+                            (selectedElementName = exResult.Material Or selectedElementNameNoUnderscores = exResult.Material) Then
                         .SelectedItems.Add(exResult)
                     End If
                     If selectedElementClass = exResult.Class AndAlso
@@ -481,9 +481,9 @@ Partial Public Class ucLCA
                 ' this assignment to succeed.
                 jsonOverall = childToken
                 Dim name As String = jsonOverall("name")
-                Dim idA As String = jsonOverall("id")
+                Dim buildingTypeId As String = jsonOverall("id")
                 colBuildingTypes.Add(name)
-                dictBuildingTypes.Add(name, idA)
+                dictBuildingTypes.Add(name, buildingTypeId)
             Next
         Catch ex As Exception
             MessageBox.Show(ex.Message, "ReadCountriesAndBuildingTypes")
