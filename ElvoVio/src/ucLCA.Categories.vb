@@ -245,12 +245,12 @@ Partial Public Class ucLCA
         myNumberFormatInfo.NumberDecimalDigits = 0
         ' The unit column uses UnitItem as both display and value, so a cell stores the text, such
         ' as "Area".
-        Dim cbUnits As New ObservableCollection(Of UnitInfo)
-        cbUnits.Add(New UnitInfo("Volume"))
-        cbUnits.Add(New UnitInfo("Area"))
-        cbUnits.Add(New UnitInfo("Length"))
-        cbUnits.Add(New UnitInfo("Pieces"))
-        cbUnits.Add(New UnitInfo("Skip"))
+        Dim unitList As New ObservableCollection(Of UnitInfo)
+        unitList.Add(New UnitInfo("Volume"))
+        unitList.Add(New UnitInfo("Area"))
+        unitList.Add(New UnitInfo("Length"))
+        unitList.Add(New UnitInfo("Pieces"))
+        unitList.Add(New UnitInfo("Skip"))
 
         Try
             SfDataGrid2.AutoGenerateColumns = False
@@ -266,7 +266,7 @@ Partial Public Class ucLCA
             SfDataGrid2.Columns.Add(New Syncfusion.WinForms.DataGrid.GridTextColumn With {.MappingName = "Name", .HeaderText = "Material", .Width = 200, .AllowEditing = True, .AllowResizing = True})
             SfDataGrid2.Columns.Add(New Syncfusion.WinForms.DataGrid.GridImageColumn With {.MappingName = "Count", .HeaderText = "Count", .MaximumWidth = 100, .AllowEditing = False})
 
-            SfDataGrid2.Columns.Add(New Syncfusion.WinForms.DataGrid.GridComboBoxColumn With {.MappingName = "Unit", .HeaderText = "Unit", .DisplayMember = "UnitItem", .ValueMember = "UnitItem", .DropDownStyle = DropDownStyle.DropDownList, .DataSource = cbUnits})
+            SfDataGrid2.Columns.Add(New Syncfusion.WinForms.DataGrid.GridComboBoxColumn With {.MappingName = "Unit", .HeaderText = "Unit", .DisplayMember = "UnitItem", .ValueMember = "UnitItem", .DropDownStyle = DropDownStyle.DropDownList, .DataSource = unitList})
             SfDataGrid2.Columns.Add(New Syncfusion.WinForms.DataGrid.GridImageColumn With {.MappingName = "Map", .HeaderText = "Map", .Width = 60, .AllowEditing = False})
             SfDataGrid2.Columns.Add(New Syncfusion.WinForms.DataGrid.GridImageColumn With {.MappingName = "MappedIcon", .HeaderText = "", .Width = 35, .AllowEditing = False})
             SfDataGrid2.Columns.Add(New Syncfusion.WinForms.DataGrid.GridTextColumn With {.MappingName = "MappedMaterial", .HeaderText = "Mapped", .Width = 150, .AllowEditing = False, .AllowResizing = True})

@@ -12,12 +12,12 @@ Partial Public Class ucLCA
     Inherits System.Windows.Forms.UserControl
 
 
-    Public Sub ApplyFilter(par As Boolean)
+    Public Sub ApplyFilter(closeDropdownsFirst As Boolean)
         Try
 
             ' Callers passing True get all dropdowns closed before filtering. The Leave handlers
             ' pass False and call closeDropdowns themselves afterwards.
-            If par Then
+            If closeDropdownsFirst Then
                 cbEpd.ShowDropDown()
                 closeDropdowns()
             End If
@@ -302,8 +302,8 @@ Partial Public Class ucLCA
             ' detail view.
             SfDataGrid1.AutoGenerateRelations = False
 
-            Dim viewDefinition1 As GridViewDefinition = New GridViewDefinition()
-            viewDefinition1.RelationalColumn = "Families"
+            Dim viewDefinition As GridViewDefinition = New GridViewDefinition()
+            viewDefinition.RelationalColumn = "Families"
             childGrid = New Syncfusion.WinForms.DataGrid.SfDataGrid()
             With childGrid
                 .AutoSizeColumnsMode = AutoSizeColumnsMode.ColumnHeader
@@ -325,8 +325,8 @@ Partial Public Class ucLCA
             childGrid.Columns.Add(New GridNumericColumn() With {.MappingName = "Count", .HeaderText = "Count", .AllowEditing = False, .NumberFormatInfo = numInfo, .Width = 100})
             ' Func stays mapped but is hidden.
             childGrid.Columns("Func").Visible = False
-            viewDefinition1.DataGrid = childGrid
-            SfDataGrid1.DetailsViewDefinitions.Add(viewDefinition1)
+            viewDefinition.DataGrid = childGrid
+            SfDataGrid1.DetailsViewDefinitions.Add(viewDefinition)
             ' The expander renderer is removed before the custom one is added, so the key is not
             ' added twice.
             SfDataGrid1.CellRenderers.Remove("DetailsViewExpander")
