@@ -79,7 +79,7 @@ Partial Public Class ucLCA
     End Sub
 
     Private Sub sfDataGrid2_QueryUnboundColumnInfo(sender As Object, e As QueryUnboundColumnInfoArgs) Handles SfDataGrid2.QueryUnboundColumnInfo
-        Dim mtrls As MaterialInfo = e.Record
+        Dim material As MaterialInfo = e.Record
         Try
             If e.UnboundAction = UnboundActions.QueryData Then
                 For Each field In revitFields
@@ -87,7 +87,7 @@ Partial Public Class ucLCA
                         Try
                             ' A material without this parameter throws here and gets an empty cell
                             ' instead of failing the whole row.
-                            e.Value = mtrls.Parameters(field).ToString
+                            e.Value = material.Parameters(field).ToString
                         Catch ex As Exception
                             e.Value = ""
                         End Try
@@ -98,7 +98,7 @@ Partial Public Class ucLCA
                 For Each field In revitFields2
                     If field = e.Column.MappingName Then
                         Try
-                            e.Value = mtrls.Parameters2(field).ToString
+                            e.Value = material.Parameters2(field).ToString
                         Catch ex As Exception
                             e.Value = ""
                         End Try
@@ -111,7 +111,7 @@ Partial Public Class ucLCA
     End Sub
 
     Private Sub SfDataGrid2_QueryImageCellStyle(sender As Object, e As Events.QueryImageCellStyleEventArgs) Handles SfDataGrid2.QueryImageCellStyle
-        Dim msrs As MaterialInfo = e.Record
+        Dim material As MaterialInfo = e.Record
         Try
             If e.Column.MappingName = "Map" Then
                 e.ImageLayout = ImageLayout.None
@@ -127,7 +127,7 @@ Partial Public Class ucLCA
             If e.Column.MappingName = "Icon" Then
                 e.ImageLayout = ImageLayout.None
                 e.TextImageRelation = TextImageRelation.ImageBeforeText
-                If msrs.Composite Then
+                If material.Composite Then
                     e.Image = ImageList2.Images.Item("structure.ico")
                 End If
             End If
@@ -137,7 +137,7 @@ Partial Public Class ucLCA
                 e.TextImageRelation = TextImageRelation.ImageBeforeText
                 ' No matching resource, or one that is neither generic nor an assembly, leaves the
                 ' cell without an image.
-                Dim resource As ResourceInfo = ResourceCollection.FirstOrDefault(Function(x) x.Id = msrs.ResourceId)
+                Dim resource As ResourceInfo = ResourceCollection.FirstOrDefault(Function(x) x.Id = material.ResourceId)
 
                 If resource IsNot Nothing Then
 
@@ -157,7 +157,7 @@ Partial Public Class ucLCA
             If e.Column.MappingName = "Mapped" Then
                 ' VB treats a Nothing string as equal to "", so a null MappedMaterial also shows
                 ' "Not mapped".
-                If msrs.Mapped = False Or msrs.MappedMaterial = "" Or msrs.MappedMaterial = "none" Then
+                If material.Mapped = False Or material.MappedMaterial = "" Or material.MappedMaterial = "none" Then
                     e.DisplayText = "Not mapped"
                     e.ImageLayout = ImageLayout.None
                     e.TextImageRelation = TextImageRelation.ImageBeforeText
@@ -185,24 +185,24 @@ Partial Public Class ucLCA
             ' Two items are always added so that Items(0) and Items(1) can be indexed below
             ' without checks.
             e.ToolTipInfo.Items.AddRange(New Syncfusion.WinForms.Controls.ToolTipItem() {toolTipItem1, toolTipItem2})
-            Dim msrs As MaterialInfo = e.Record
+            Dim material As MaterialInfo = e.Record
             ' Tooltip text is only filled in when the hovered row is the row this record resolves
             ' to.
-            Dim CountColumnBoundIndex As Integer = DataGridIndexResolver.ResolveToRowIndex(SfDataGrid2.TableControl, msrs)
+            Dim recordRowIndex As Integer = DataGridIndexResolver.ResolveToRowIndex(SfDataGrid2.TableControl, material)
             If selectedUnits = "Metric" Then
-                Select Case msrs.Unit
+                Select Case material.Unit
                     Case "Volume"
-                        quant = msrs.Volume
+                        quant = material.Volume
                         typeStr = " m3"
                     Case "Area"
-                        quant = msrs.Area
+                        quant = material.Area
                         typeStr = " m2"
                     Case "Length"
-                        quant = msrs.Length
+                        quant = material.Length
                         typeStr = " m"
                     Case "Pieces"
                         pieces = True
-                        count = msrs.Count
+                        count = material.Count
                         If count = 1 Then
                             typeStr = " piece"
                         Else
@@ -210,19 +210,19 @@ Partial Public Class ucLCA
                         End If
                 End Select
             Else
-                Select Case msrs.Unit
+                Select Case material.Unit
                     Case "Volume"
-                        quant = msrs.VolumeCuFt
+                        quant = material.VolumeCuFt
                         typeStr = " cu ft"
                     Case "Area"
-                        quant = msrs.AreaSqFt
+                        quant = material.AreaSqFt
                         typeStr = " sq ft"
                     Case "Length"
-                        quant = msrs.LengthFt
+                        quant = material.LengthFt
                         typeStr = " ft"
                     Case "Pieces"
                         pieces = True
-                        count = msrs.Count
+                        count = material.Count
                         If count = 1 Then
                             typeStr = " piece"
                         Else
@@ -233,7 +233,7 @@ Partial Public Class ucLCA
 
             e.ToolTipInfo.Items(0).Style.Font = New Font("Segoe UI", 9)
             If e.Column.MappingName = "Count" Then
-                If e.RowIndex = CountColumnBoundIndex Then
+                If e.RowIndex = recordRowIndex Then
                     e.ToolTipInfo.Items(0).Text = "Total quantity:"
                     If pieces = False Then
                         ' The quantity is rounded to three decimals, so 12.34567 shows as
@@ -249,8 +249,8 @@ Partial Public Class ucLCA
             End If
 
             If e.Column.MappingName = "MappedIcon" Then
-                If e.RowIndex = CountColumnBoundIndex Then
-                    Dim resource As ResourceInfo = ResourceCollection.FirstOrDefault(Function(x) x.Id = msrs.ResourceId)
+                If e.RowIndex = recordRowIndex Then
+                    Dim resource As ResourceInfo = ResourceCollection.FirstOrDefault(Function(x) x.Id = material.ResourceId)
                     If resource IsNot Nothing Then
                         If resource.Environment = "generic" And resource.Construction = False Then
                             e.ToolTipInfo.Items(0).Style.Font = New Font("Segoe UI", 9)
@@ -286,12 +286,12 @@ Partial Public Class ucLCA
         Dim grid As SfDataGrid = CType(e.OriginalSender, SfDataGrid)
         Dim selection As ObservableCollection(Of Object) = grid.SelectedItems
         ' When the selection is cleared SelectedItem is Nothing, and the mapping id and name are blank.
-        Dim msrs As MaterialInfo = grid.SelectedItem
+        Dim material As MaterialInfo = grid.SelectedItem
         Try
             ' The mapping id and name come from the current item, while the element list gathers
             ' the elements of every selected row.
-            lcaId = If(msrs?.ResourceId, "")
-            lcaName = If(msrs?.MappedMaterial, "")
+            lcaId = If(material?.ResourceId, "")
+            lcaName = If(material?.MappedMaterial, "")
 
             selectedElements = New List(Of Autodesk.Revit.DB.Element)
             For Each item As MaterialInfo In selection
@@ -318,7 +318,7 @@ Partial Public Class ucLCA
             If e.DataColumn.GridColumn.MappingName = "Map" AndAlso e.DataRow.RowIndex > 0 AndAlso curMaterialInfo IsNot Nothing Then
                 Dim c As RowColumnIndex = SfDataGrid2.TableControl.PointToCellRowColumnIndex(e.MouseEventArgs.Location, False)
                 Dim p As Point = SfDataGrid2.TableControl.GetCellRectangle(c.RowIndex, c.ColumnIndex, False).Location
-                Dim msrs As New Mappings
+                Dim mappingsForm As New Mappings
                 ' The Mappings window is about 800 pixels wide, so a cell closer than that to the
                 ' primary screen's right edge opens it 800 pixels further left. For example, on a
                 ' 1920-wide screen a cell at screen X 1500 leaves 420, so the window is shifted
@@ -326,10 +326,10 @@ Partial Public Class ucLCA
                 If My.Computer.Screen.Bounds.Size.Width - SfDataGrid2.PointToScreen(p).X < 800 Then
                     p = New Point(p.X - 800, p.Y)
                 End If
-                msrs.StartPosition = FormStartPosition.Manual
-                msrs.Location = SfDataGrid2.PointToScreen(p)
+                mappingsForm.StartPosition = FormStartPosition.Manual
+                mappingsForm.Location = SfDataGrid2.PointToScreen(p)
                 ' Each click opens a new modeless Mappings window.
-                msrs.Show()
+                mappingsForm.Show()
             End If
         Catch ex As Exception
 
