@@ -59,18 +59,17 @@ Partial Public Class ucLCA
             Graphics.PrimaryXAxis.LabelRotate = True
             Graphics.PrimaryXAxis.LabelRotateAngle = -90
 
-            ' Sorting descending here is what makes count1 the rank, with 1 being the largest
-            ' result.
+            ' Sorting descending here is what gives the largest result rank 1.
             Dim orderedResultInfo As New ObservableCollection(Of ResultInfo)(results.Results.OrderByDescending(Function(s) s.ResultAbsolute))
 
-            Dim count1 = 1
+            Dim rank = 1
             For Each row In orderedResultInfo
                 ' The rank prefix keeps categories distinct when two results share a material
                 ' name. Graphics_ChartFormatAxisLabel removes it again for display.
-                Dim cat = count1.ToString + "." + row.Material
+                Dim cat = rank.ToString + "." + row.Material
                 Dim value As Double = row.ResultAbsolute
 
-                ' Results at or below zero are skipped. That means i and count1 advance only for
+                ' Results at or below zero are skipped. That means i and rank advance only for
                 ' plotted points, which keeps Styles(i) aligned with the point just added.
                 If (value > 0) Then
 
@@ -94,7 +93,7 @@ Partial Public Class ucLCA
                             series1.Styles(i).Interior = New Syncfusion.Drawing.BrushInfo(System.Drawing.Color.FromArgb(51, 168, 0))
                     End Select
                     i = i + 1
-                    count1 = count1 + 1
+                    rank = rank + 1
 
                 End If
             Next
@@ -138,7 +137,7 @@ Partial Public Class ucLCA
 
     Sub PopulateChart2()
         Dim i = 0
-        Dim lank As String = ""
+        Dim rankLabel As String = ""
         Try
             Graphics.Skins = Syncfusion.Windows.Forms.Chart.Skins.Office2016Black
             Graphics.Series.Clear()
@@ -157,11 +156,11 @@ Partial Public Class ucLCA
                     ' Ranks below 10 are zero-padded, so labels read "01".."09", then "10"
                     ' onwards. These labels carry only the rank, not the material name.
                     If i < 9 Then
-                        lank = "0" + (i + 1).ToString
+                        rankLabel = "0" + (i + 1).ToString
                     Else
-                        lank = (i + 1).ToString
+                        rankLabel = (i + 1).ToString
                     End If
-                    series1.Points.Add(lank, value)
+                    series1.Points.Add(rankLabel, value)
                     series1.Style.TextOffset = 10.0
                     series1.SmartLabels = True
 
@@ -238,7 +237,7 @@ Partial Public Class ucLCA
     End Function
 
     Private Sub tsbLogin_Click(sender As Object, e As EventArgs) Handles tsbLogin.Click
-        Dim interface1 As New Seltator.Interface
+        Dim apiInterface As New Seltator.Interface
 
         Try
             ' Credentials come from My.Settings, not from LoginInfo. An edit only reaches this
@@ -249,9 +248,9 @@ Partial Public Class ucLCA
             ' The button caption doubles as the session state: "Login" means logged out, and any
             ' other caption means logged in.
             If tsbLogin.Text = "Login" Then
-                Dim aToken As Seltator.User = interface1.ApiLogin(username, password)
-                ' A Nothing token is treated as a rejected login.
-                If aToken Is Nothing Then
+                Dim user As Seltator.User = apiInterface.ApiLogin(username, password)
+                ' A Nothing user is treated as a rejected login.
+                If user Is Nothing Then
                     MessageBox.Show("Wrong username or password", "Login", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     tsbLogin.Text = "Login"
                     tslLogged.Text = ""
@@ -264,7 +263,7 @@ Partial Public Class ucLCA
             Else
                 ' The caption and label reset after ApiLogout returns, whatever its result. If
                 ' ApiLogout throws, the catch runs instead and the caption stays "Logout".
-                interface1.ApiLogout()
+                apiInterface.ApiLogout()
                 tsbLogin.Text = "Login"
                 tslLogged.Text = ""
             End If
@@ -423,7 +422,7 @@ Partial Public Class ucLCA
                 Dim unit As String = ""
                 Dim availableUnits As String = ""
                 Dim group As String = ""
-                Dim visible As Boolean = True
+                Dim split As Boolean = True
 
                 ' Section names must be integer ids. A non-numeric name throws, which stops the
                 ' whole loop, so iniCollection keeps only the sections read before it.
@@ -464,7 +463,7 @@ Partial Public Class ucLCA
                 ' Ignored sections are left out of iniCollection, so SaveIni does not write them
                 ' back.
                 If Not ignore Then
-                    iniCollection.Add(New IniInfo(id, name, unit, availableUnits, group, visible))
+                    iniCollection.Add(New IniInfo(id, name, unit, availableUnits, group, split))
                 End If
 
             Next
