@@ -301,17 +301,17 @@ Partial Public Class ucLCA
                 End If
             Next
             'get results
-            Dim results As IEnumerable(Of CalculationResult)
+            Dim calculationResults As IEnumerable(Of CalculationResult)
 
-            results = apiInterface.StartCalculationRequest("LCA", ModPublic.apimaterials, revitVersion, pluginVersion, ModPublic.additionalFields, ModPublic.grossArea, thicknessunits, securityToken, OriginatingSystem, ModPublic.bypassCache)
+            calculationResults = apiInterface.StartCalculationRequest("LCA", ModPublic.apimaterials, revitVersion, pluginVersion, ModPublic.additionalFields, ModPublic.grossArea, thicknessunits, securityToken, OriginatingSystem, ModPublic.bypassCache)
             ' The cache bypass applies to one request only. It is cleared only when the request
             ' returns without throwing.
             ModPublic.bypassCache = False
 
             ' When the request returns nothing, the result is fetched again with
             ' GetCalculationResult.
-            If results Is Nothing Then
-                results = apiInterface.GetCalculationResult("LCA", revitVersion, pluginVersion, securityToken)
+            If calculationResults Is Nothing Then
+                calculationResults = apiInterface.GetCalculationResult("LCA", revitVersion, pluginVersion, securityToken)
 
             End If
 
@@ -319,7 +319,7 @@ Partial Public Class ucLCA
             ' visible as well.
             TabControl.SelectedTab = TabResults
 
-            If results Is Nothing Then
+            If calculationResults Is Nothing Then
                 SfDataGrid3.DataSource = Nothing
                 tslTotal.Text = "kg CO₂e/m²" & vbNewLine & "ton CO₂e"
                 ' Image 7 is the same image UpdateBenchmark uses for a letter outside A–G.
@@ -337,14 +337,14 @@ Partial Public Class ucLCA
             ModPublic.results = New ResultCollection
             Dim scopetotals As New List(Of Tuple(Of String, String, Boolean))
 
-            For Each r As Seltator.CalculationResult In results
+            For Each r As Seltator.CalculationResult In calculationResults
                 Dim ifc = r.IFCMaterial
                 Dim category = r.Category
                 Dim elemType = r.Type
                 Dim clas = r.Class
                 Dim warning = r.Warning
                 Dim id = r.IdData
-                Dim api = r.DataLabel
+                Dim dataLabel = r.DataLabel
                 Dim usercl = r.UserClassification
                 ' ResultAbsolute is divided by 1000 and rounded to one decimal, so 12345 becomes
                 ' 12.3. The project total adds up these rounded values and is shown in tons.
@@ -357,7 +357,7 @@ Partial Public Class ucLCA
 
                 ' Results with a blank id, or a data label of exactly "none", are neither listed
                 ' nor counted.
-                If Not id.Trim = "" And Not api = "none" Then
+                If Not id.Trim = "" And Not dataLabel = "none" Then
                     ' A warning that starts with "no quantity", in any case, zeroes both quintile
                     ' shares so the row gets no share rating.
                     If warning.ToLower.StartsWith("no quantity") Then
@@ -367,10 +367,10 @@ Partial Public Class ucLCA
                     ' Only results whose IdData matches a model material Id reach the grid and the
                     ' total. A result with no matching material is dropped without a message.
                     Dim m As MaterialInfo = ModPublic.materials.Materials.FirstOrDefault(Function(p) p.Id = id) ' here id = RevitId
-                    Dim fIC As String 'In few cases the ifc-id (r.IFCMaterial) was being added as the family (m.Family) instead of (k.Family), for most elements family is an empty String ''
+                    Dim familyName As String 'In few cases the ifc-id (r.IFCMaterial) was being added as the family (m.Family) instead of (k.Family), for most elements family is an empty String ''
                     If Not m Is Nothing Then
-                        fIC = m.Family
-                        ModPublic.results.Results.Add(New ResultInfo(1, ifc, category, fIC, elemType, clas, absk, intk, abspercent, relshare, absq, warning, id, api, m.Composite, usercl, " ", thk))
+                        familyName = m.Family
+                        ModPublic.results.Results.Add(New ResultInfo(1, ifc, category, familyName, elemType, clas, absk, intk, abspercent, relshare, absq, warning, id, dataLabel, m.Composite, usercl, " ", thk))
                         ModPublic.total += absk
                     End If
                     ' A matched material stores the returned data label and is marked as mapped.
@@ -378,7 +378,7 @@ Partial Public Class ucLCA
 
                     If Not k Is Nothing Then
                         k.ResourceId = r.IdData
-                        k.MappedMaterial = api
+                        k.MappedMaterial = dataLabel
                         k.Mapped = True
                     End If
                 End If

@@ -291,10 +291,10 @@ Partial Public Class ucLCA
                 End If
 
 
-                Dim project As New Seltator.Interface
+                Dim apiInterface As New Seltator.Interface
                 ' pluginVersion sends the add-in version with the request. A Nothing result opens no
                 ' form.
-                Dim result As String = project.TestLcaProfile(lcaId, pluginVersion)
+                Dim result As String = apiInterface.TestLcaProfile(lcaId, pluginVersion)
 
                 If result IsNot Nothing Then
                     ' lcaUrl is set before the form is created, so the form sees the new value.
@@ -332,8 +332,8 @@ Partial Public Class ucLCA
                 End If
 
 
-                Dim project As New Seltator.Interface
-                Dim result As String = project.TestLcaProfile(lcaId, pluginVersion)
+                Dim apiInterface As New Seltator.Interface
+                Dim result As String = apiInterface.TestLcaProfile(lcaId, pluginVersion)
 
                 If result IsNot Nothing Then
                     lcaUrl = result
