@@ -9,15 +9,15 @@ Imports System.ComponentModel
 Module ModElements
 
     ''' <summary>
-    ''' Reads the first selected element into module fields. The secondary fields and the material
+    ''' Reads the first selected element into module fields. The mullion fields and the material
     ''' list are reset first, so an empty or failed read never keeps values from an earlier element.
     ''' </summary>
     Friend Sub GetElement(uidoc As UIDocument, doc As Document)
 
         selectedElementMaterials = New List(Of String)
-        selectedElementCategory2 = ""
-        selectedElementClass2 = ""
-        selectedElementName2 = ""
+        selectedMullionCategory = ""
+        selectedMullionClass = ""
+        selectedMullionName = ""
 
         Try
 
@@ -126,7 +126,7 @@ Module ModElements
 
                 Dim NewWall As Wall = TryCast(selectedElement, Wall)
 
-                ' For a curtain wall the primary fields describe its first panel and the secondary
+                ' For a curtain wall the primary fields describe its first panel and the mullion
                 ' fields its first mullion. Both their materials are appended to the wall's list.
                 If NewWall IsNot Nothing AndAlso NewWall.WallType.Kind = WallKind.Curtain Then
                     ' Retrieve the first panel or mullion id
@@ -162,9 +162,9 @@ Module ModElements
 
                     If mu IsNot Nothing Then
                         'MULLION
-                        selectedElementCategory2 = mu.Category.Name
-                        selectedElementClass2 = mu.GetType().Name
-                        selectedElementName2 = mu.Name
+                        selectedMullionCategory = mu.Category.Name
+                        selectedMullionClass = mu.GetType().Name
+                        selectedMullionName = mu.Name
 
                         For Each elementId2 As ElementId In mu.GetMaterialIds(False)
                             m = TryCast(doc.GetElement(elementId2), Material)

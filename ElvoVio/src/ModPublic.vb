@@ -39,9 +39,9 @@ Module ModPublic
     Public selectedElementType As String
     Public selectedElementUnit As String
     Public selectedElementThickness As Double
-    Public selectedElementName2 As String
-    Public selectedElementClass2 As String
-    Public selectedElementCategory2 As String
+    Public selectedMullionName As String
+    Public selectedMullionClass As String
+    Public selectedMullionCategory As String
     Public ExEvent As ExternalEvent
     Public handler As IExternalEventHandler
     Public intEventFunction As Integer

@@ -281,9 +281,9 @@ Partial Public Class ucLCA
             Dim databaseGroup As List(Of Group) = SfDataGrid2.View.TopLevelGroup.Groups
             Dim i = 0
             Dim groupIndex As Integer = 0
-            Dim backupGroupIndex As Integer = 0
+            Dim mullionGroupIndex As Integer = 0
             Dim found As Boolean = False
-            Dim backupFound = False
+            Dim mullionFound = False
             For Each group As Group In databaseGroup
                 ' Empty groups are skipped because they have no first record to read the category
                 ' from.
@@ -295,9 +295,9 @@ Partial Public Class ucLCA
                         groupIndex = i
                         found = True
                     End If
-                    If item.Category = selectedElementCategory2 Then
-                        backupGroupIndex = i
-                        backupFound = True
+                    If item.Category = selectedMullionCategory Then
+                        mullionGroupIndex = i
+                        mullionFound = True
                     End If
                 End If
                 i += 1
@@ -306,10 +306,10 @@ Partial Public Class ucLCA
                 Dim expandGroup = SfDataGrid2.View.TopLevelGroup.Groups(groupIndex)
                 SfDataGrid2.ExpandGroup(expandGroup)
             End If
-            ' The backup category is expanded on its own, so up to two groups can open. If both
+            ' The mullion's category is expanded on its own, so up to two groups can open. If both
             ' categories point at the same group, that group is expanded twice.
-            If backupFound Then
-                Dim expandGroup = SfDataGrid2.View.TopLevelGroup.Groups(backupGroupIndex)
+            If mullionFound Then
+                Dim expandGroup = SfDataGrid2.View.TopLevelGroup.Groups(mullionGroupIndex)
                 SfDataGrid2.ExpandGroup(expandGroup)
             End If
 
@@ -337,10 +337,10 @@ Partial Public Class ucLCA
                 End If
                 ' The second class and name pair ignores family and type. A row can be added by
                 ' more than one rule.
-                If selectedElementClass2 = item.Class AndAlso selectedElementName2 = item.Name Then
+                If selectedMullionClass = item.Class AndAlso selectedMullionName = item.Name Then
                     SfDataGrid2.SelectedItems.Add(item)
                 End If
-                If selectedElementClass2 = item.Class AndAlso selectedElementMaterials.Contains(item.Name) Then
+                If selectedMullionClass = item.Class AndAlso selectedElementMaterials.Contains(item.Name) Then
                     SfDataGrid2.SelectedItems.Add(item)
                 End If
             Next

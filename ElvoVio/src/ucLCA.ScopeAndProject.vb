@@ -48,7 +48,7 @@ Partial Public Class ucLCA
                             intGroupExpanded = intGroups
                             blCategoryFound = True
                         End If
-                        If exResult.Category = selectedElementCategory2 Then
+                        If exResult.Category = selectedMullionCategory Then
                             intGroupExpanded2 = intGroups
                             blCategoryFound2 = True
                         End If
@@ -96,11 +96,11 @@ Partial Public Class ucLCA
                             listMaterialNames.Contains(exResult.Material) Then
                         .SelectedItems.Add(exResult)
                     End If
-                    If selectedElementClass2 = exResult.Class AndAlso
-                            selectedElementName2 = exResult.Material Then
+                    If selectedMullionClass = exResult.Class AndAlso
+                            selectedMullionName = exResult.Material Then
                         .SelectedItems.Add(exResult)
                     End If
-                    If selectedElementClass2 = exResult.Class AndAlso
+                    If selectedMullionClass = exResult.Class AndAlso
                         selectedElementMaterials.Contains(exResult.Material) Then
                         .SelectedItems.Add(exResult)
                     End If
